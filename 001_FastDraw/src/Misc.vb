@@ -30,7 +30,7 @@ Public Class Misc
         ''' Zeroes the counters for every instance, since the array is Shared.
         ''' </summary>
         Public Sub ClearStats()
-            Array.Clear(Statvalues)
+            Array.Clear(Statvalues, 0, Statvalues.Length)
         End Sub
 
         ''' <summary>

@@ -248,7 +248,7 @@ Public Class Tools
                                            Pixel(f, BackColour)
                                            Zbuffer(f) = 268435455
                                        End Sub)
-        Array.Clear(Statvalues)
+        Array.Clear(Statvalues, 0, Statvalues.Length)
         Alpha = oldFade
     End Sub
 
@@ -267,7 +267,7 @@ Public Class Tools
                                            End If
                                            Zbuffer(cc) = 268435455
                                        End Sub)
-        Array.Clear(Statvalues)
+        Array.Clear(Statvalues, 0, Statvalues.Length)
     End Sub
     Sub MakeLight(Type As Integer, TurnedOn As Boolean, Position As Vector3, Ambient As Vector3, diffuse As Vector3, specular As Vector3, Optional Cattenuate As Single = 0.000001, Optional Latten As Single = 0.000001, Optional Qatten As Single = 0.000001)
         Dim light As Light = New Tools.Light With {.Type = Type, .TurnedON = TurnedOn, .Position = Position, .Ambient = Ambient, .Diffuse = diffuse, .Specular = specular, .ConstantAttenuation = Cattenuate, .LinearAttenuation = Latten, .QuadraticAttenuation = Qatten}
