@@ -1096,7 +1096,7 @@ Public Class Tools
     Private Sub Pixel(ByRef Location As Integer, ByRef Colour As Integer)
         Dim TempRB As Int32 = Colour And &HFF00FF
         Dim TempG As Int32 = Colour And &HFF00
-        TempRB += (((Bigarray(Location) And &HFF00FF) - TempRB) * Alpha) >> 8
+        TempRB += CInt((((Bigarray(Location) And &HFF00FF) - TempRB) * CLng(Alpha)) >> 8)
         TempG += (((Bigarray(Location) And &HFF00) - TempG) * Alpha) >> 8
         ' The stored top byte becomes the current Alpha, not Colour's own top byte.
         Bigarray(Location) = (Alpha << 24) + (TempRB And &HFF00FF) + (TempG And &HFF00)
@@ -1112,7 +1112,7 @@ Public Class Tools
             If Z < Zbuffer(Location) Then
                 Dim TempRB As Int32 = Colour And &HFF00FF
                 Dim TempG As Int32 = Colour And &HFF00
-                TempRB += (((Bigarray(Location) And &HFF00FF) - TempRB) * Alpha) >> 8
+                TempRB += CInt((((Bigarray(Location) And &HFF00FF) - TempRB) * CLng(Alpha)) >> 8)
                 TempG += (((Bigarray(Location) And &HFF00) - TempG) * Alpha) >> 8
                 Bigarray(Location) = (Alpha << 24) + (TempRB And &HFF00FF) + (TempG And &HFF00)
                 Statvalues(1) += 1
@@ -1120,7 +1120,7 @@ Public Class Tools
         Else
             Dim TempRB As Int32 = Colour And &HFF00FF
             Dim TempG As Int32 = Colour And &HFF00
-            TempRB += (((Bigarray(Location) And &HFF00FF) - TempRB) * Alpha) >> 8
+            TempRB += CInt((((Bigarray(Location) And &HFF00FF) - TempRB) * CLng(Alpha)) >> 8)
             TempG += (((Bigarray(Location) And &HFF00) - TempG) * Alpha) >> 8
             Bigarray(Location) = (Alpha << 24) + (TempRB And &HFF00FF) + (TempG And &HFF00)
             Statvalues(1) += 1
