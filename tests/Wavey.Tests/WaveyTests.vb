@@ -1,0 +1,96 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Wavey's forms run in this process on the Xvfb display. Form1_Load reads the first command-line
+''' argument as the switch; under the runner that is "Wavey.Tests.dll", which holds an "s" (the
+''' screensaver) and no "p" (which would End the runner).
+''' </summary>
+Public Class WaveyTests
+    Private Shared ReadOnly Property Forms As Global.Wavey.My.MyProject.MyForms
+        Get
+            Return Global.Wavey.My.MyProject.Forms
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows the default Form1 and afterwards disposes both default instances. They belong to this
+    ''' thread, and no full-screen window may be left to catch the input SwitchTests sends.
+    ''' </summary>
+    Private Shared Sub WithForm1(test As Action(Of Global.Wavey.Form1))
+        Assert.DoesNotContain("p", Environment.GetCommandLineArgs()(1))
+        Try
+            Forms.Form1.Show()
+            test(Forms.Form1)
+        Finally
+            Forms.Form2 = Nothing
+            Forms.Form1 = Nothing
+            Application.DoEvents()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub TimerTickDrawsTheWave()
+        WithForm1(Sub(f)
+                      f.PictureBox1.BackgroundImage = Nothing
+                      Dim sw = Stopwatch.StartNew
+                      Do While f.PictureBox1.BackgroundImage Is Nothing AndAlso sw.ElapsedMilliseconds < 30000
+                          Application.DoEvents()
+                      Loop
+                      Dim bmp = CType(f.PictureBox1.BackgroundImage, Bitmap)
+                      Dim lit As Integer = 0
+                      For y = 0 To bmp.Height - 1 Step 3
+                          For x = 0 To bmp.Width - 1 Step 3
+                              If (bmp.GetPixel(x, y).ToArgb And &HFFFFFF) <> 0 Then lit += 1
+                          Next
+                      Next
+                      Assert.True(lit > 50, "lit pixels: " & lit)
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Sub EachGridChoiceBuildsItsOwnGrid()
+        WithForm1(Sub(f)
+                      Dim field = GetType(Global.Wavey.Form1).GetField("grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                      Dim grids As New List(Of Vector3())
+                      For i = 0 To Forms.Form2.ListBox2.Items.Count - 1
+                          Forms.Form2.ListBox2.SelectedIndex = i
+                          grids.Add(CType(field.GetValue(f), Vector3()).ToArray)
+                      Next
+                      Assert.Equal(4, grids.Count)
+                      For i = 0 To 3
+                          Assert.NotEmpty(grids(i))
+                          For j = 0 To i - 1
+                              Assert.False(grids(i).SequenceEqual(grids(j)), "grids " & j & " and " & i & " are the same")
+                          Next
+                      Next
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Sub ClosingTheSettingsSavesThemForTheNextStart()
+        WithForm1(Sub(first)
+                      Dim settings = Forms.Form2
+                      settings.ListBox1.SelectedIndex = 4
+                      settings.ListBox2.SelectedIndex = 2
+                      settings.HScrollBar1.Value = 60
+                      settings.HScrollBar5.Value = 200
+                      settings.TrackBar1.Value = 12
+                      settings.CheckBox4.Checked = True
+                      Try
+                          settings.Close()
+                          Assert.True(first.IsDisposed, "closing the settings window closes Form1")
+                          Forms.Form1.Show()
+                          Assert.NotSame(settings, Forms.Form2)
+                          Assert.Equal(4, Forms.Form2.ListBox1.SelectedIndex)
+                          Assert.Equal(2, Forms.Form2.ListBox2.SelectedIndex)
+                          Assert.Equal(200, Forms.Form2.HScrollBar5.Value)
+                          Assert.Equal(12, Forms.Form2.TrackBar1.Value)
+                          Assert.True(Forms.Form2.CheckBox4.Checked)
+                          Assert.Equal(60, Forms.Form1.framespeed)
+                          Assert.Equal(60, Forms.Form1.Timer1.Interval)
+                      Finally
+                          DeleteSetting("Wavey")
+                      End Try
+                  End Sub)
+    End Sub
+End Class
