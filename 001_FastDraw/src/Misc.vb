@@ -253,7 +253,7 @@ Public Class Misc
         End Function
 
         Public Function Lerp(ByVal Min As Long, ByVal Max As Long, ByVal Amount As Single) As Long
-            Return CInt(((Max - Min) * Amount) + Min)
+            Return CLng(((Max - Min) * Amount) + Min)
         End Function
 
         ''' <summary>
@@ -369,7 +369,7 @@ Public Class Misc
             ' An empty array makes this 0 / 0, which is NaN. The loop below then touches nothing.
             centr /= CSng(Vect.Length)
             For n = 0 To Vect.Length - 1
-                Vect(n).VLocation = (Vect(n).VLocation + centr) * Scaler
+                Vect(n).VLocation = (Vect(n).VLocation - centr) * Scaler + centr
             Next
         End Sub
 
@@ -380,7 +380,7 @@ Public Class Misc
             Next
             centr /= CSng(Vect.Length)
             For n = 0 To Vect.Length - 1
-                Vect(n) = (Vect(n) + centr) * Scaler
+                Vect(n) = (Vect(n) - centr) * Scaler + centr
             Next
         End Sub
 

@@ -222,7 +222,7 @@ Public Class Tools
     ''' depths would hide new drawing.
     ''' </summary>
     Sub ClearImage() 'Clear the array- for multiple loops immediately.
-        Parallel.For(0, ArraySize - 1, Sub(f)
+        Parallel.For(0, ArraySize, Sub(f)
                                            Bigarray(f) = BackColour
                                            Zbuffer(f) = 268435455
                                        End Sub)
@@ -244,7 +244,7 @@ Public Class Tools
         If Fade > 255 Then Fade = 255
         Dim oldFade As Integer = Alpha
         Alpha = Fade
-        Parallel.For(0, ArraySize - 1, Sub(f)
+        Parallel.For(0, ArraySize, Sub(f)
                                            Pixel(f, BackColour)
                                            Zbuffer(f) = 268435455
                                        End Sub)
@@ -258,7 +258,7 @@ Public Class Tools
     ''' are blended toward BackColour.
     ''' </summary>
     Sub FadeImage() 'Fades an existing image over time!
-        Parallel.For(0, ArraySize - 1, Sub(cc)
+        Parallel.For(0, ArraySize, Sub(cc)
                                            If Bigarray(cc) > 0 Then
                                                Dim xx = Alpha << 24
                                                Pixel(cc, xx)
@@ -1138,12 +1138,12 @@ Public Class Tools
 
 
     Sub DrawSpline(points() As Vector2, ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim temp(points.Length) As Vector3
+        Dim temp(points.Length - 1) As Vector3
         For i = 0 To points.Length - 1
             temp(i) = New Vector3(points(i).X, points(i).Y, 1)
         Next
         Dim Curvepts() As Vector3 = Spline(temp, Segments)
-        For i = 1 To Curvepts.Length - (Segments + 1)
+        For i = 1 To Curvepts.Length - 1
             Dim a As New Vector2(Curvepts(i - 1).X, Curvepts(i - 1).Y)
             Dim b As New Vector2(Curvepts(i).X, Curvepts(i).Y)
             DrawLine(a, b, Colour)
@@ -1151,42 +1151,42 @@ Public Class Tools
     End Sub
 
     Sub DrawSpline(points() As PointF, ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim temp(points.Length) As Vector2
+        Dim temp(points.Length - 1) As Vector2
         For i = 0 To points.Length - 1
             temp(i) = New Vector2(points(i).X, points(i).Y)
         Next
         DrawSpline(temp, Segments, Colour)
     End Sub
     Sub DrawSpline(points() As Point, ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim temp(points.Length) As Vector2
+        Dim temp(points.Length - 1) As Vector2
         For i = 0 To points.Length - 1
             temp(i) = New Vector2(points(i).X, points(i).Y)
         Next
         DrawSpline(temp, Segments, Colour)
     End Sub
     Sub DrawSpline(x As Integer(), y As Integer(), ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim points(x.Length) As Vector2
+        Dim points(x.Length - 1) As Vector2
         For i = 0 To x.Length - 1
             points(i) = New Vector2(x(i), y(i))
         Next
         DrawSpline(points, Segments, Colour)
     End Sub
     Sub DrawSpline(x As Single(), y As Single(), z As Single(), ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim points(x.Length) As Vector3
+        Dim points(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             points(i) = New Vector3(x(i), y(i), z(i))
         Next
         DrawSpline(points, Segments, Colour)
     End Sub
     Sub DrawSpline(x As Integer(), y As Integer(), z As Integer(), ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim points(x.Length) As Vector3
+        Dim points(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             points(i) = New Vector3(x(i), y(i), z(i))
         Next
         DrawSpline(points, Segments, Colour)
     End Sub
     Sub DrawSpline(x As Single(), y As Single(), ByRef Segments As Integer, ByRef Colour As Integer)
-        Dim points(x.Length) As Vector2
+        Dim points(x.Length - 1) As Vector2
         For i = 0 To x.Length - 1
             points(i) = New Vector2(x(i), y(i))
         Next
@@ -1200,12 +1200,12 @@ Public Class Tools
         GetSpline = Spline(points, Segments)
     End Function
     Function GetSpline(ByRef points() As Vector2, ByRef Segments As Integer) As Vector2()
-        Dim _newpoints(points.Length) As Vector3
+        Dim _newpoints(points.Length - 1) As Vector3
         For i = 0 To points.Length - 1
             _newpoints(i) = New Vector3(points(i).X, points(i).Y, 1)
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As Vector2
+        Dim outpnts(pnts.Length - 1) As Vector2
         For i = 0 To pnts.Length - 1
             outpnts(i) = New Vector2(pnts(i).X, pnts(i).Y)
         Next
@@ -1216,72 +1216,72 @@ Public Class Tools
     ''' even.
     ''' </summary>
     Function GetSpline(ByRef points() As Point, ByRef Segments As Integer) As Point()
-        Dim _newpoints(points.Length) As Vector3
+        Dim _newpoints(points.Length - 1) As Vector3
         For i = 0 To points.Length - 1
             _newpoints(i) = New Vector3(points(i).X, points(i).Y, 1)
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As Point
+        Dim outpnts(pnts.Length - 1) As Point
         For i = 0 To pnts.Length - 1
             outpnts(i) = New Point(pnts(i).X, pnts(i).Y)
         Next
         GetSpline = outpnts
     End Function
     Function GetSpline(ByRef points() As PointF, ByRef Segments As Integer) As PointF()
-        Dim _newpoints(points.Length) As Vector3
+        Dim _newpoints(points.Length - 1) As Vector3
         For i = 0 To points.Length - 1
             _newpoints(i) = New Vector3(points(i).X, points(i).Y, 1)
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As PointF
+        Dim outpnts(pnts.Length - 1) As PointF
         For i = 0 To pnts.Length - 1
-            outpnts(i) = New PointF(CInt(pnts(i).X), CInt(pnts(i).Y))
+            outpnts(i) = New PointF(pnts(i).X, pnts(i).Y)
         Next
         GetSpline = outpnts
     End Function
     Function GetSpline(ByRef x() As Integer, ByRef y() As Integer, ByRef Segments As Integer) As Point()
-        Dim _newpoints(x.Length) As Vector3
+        Dim _newpoints(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             _newpoints(i) = New Vector3(x(i), y(i), 1)
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As Point
+        Dim outpnts(pnts.Length - 1) As Point
         For i = 0 To pnts.Length - 1
             outpnts(i) = New Point(pnts(i).X, pnts(i).Y)
         Next
         GetSpline = outpnts
     End Function
     Function GetSpline(ByRef x() As Single, ByRef y() As Single, ByRef Segments As Integer) As PointF()
-        Dim _newpoints(x.Length) As Vector3
+        Dim _newpoints(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             _newpoints(i) = New Vector3(x(i), y(i), 1)
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As PointF
+        Dim outpnts(pnts.Length - 1) As PointF
         For i = 0 To pnts.Length - 1
             outpnts(i) = New PointF(pnts(i).X, pnts(i).Y)
         Next
         GetSpline = outpnts
     End Function
     Function GetSpline(ByRef x() As Integer, ByRef y() As Integer, ByRef z() As Integer, ByRef Segments As Integer) As Point()
-        Dim _newpoints(x.Length) As Vector3
+        Dim _newpoints(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             _newpoints(i) = New Vector3(x(i), y(i), z(i))
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As Point
+        Dim outpnts(pnts.Length - 1) As Point
         For i = 0 To pnts.Length - 1
             outpnts(i) = New Point(pnts(i).X, pnts(i).Y)
         Next
         GetSpline = outpnts
     End Function
     Function GetSpline(ByRef x() As Single, ByRef y() As Single, ByRef z() As Single, ByRef Segments As Integer) As PointF()
-        Dim _newpoints(x.Length) As Vector3
+        Dim _newpoints(x.Length - 1) As Vector3
         For i = 0 To x.Length - 1
             _newpoints(i) = New Vector3(x(i), y(i), z(i))
         Next
         Dim pnts() As Vector3 = Spline(_newpoints, Segments)
-        Dim outpnts(pnts.Length) As PointF
+        Dim outpnts(pnts.Length - 1) As PointF
         For i = 0 To pnts.Length - 1
             outpnts(i) = New PointF(pnts(i).X, pnts(i).Y)
         Next
@@ -1634,7 +1634,6 @@ Public Class Tools
     Sub DrawFilledCircle(xpos As Integer, ypos As Integer, radius As Single, ByRef Colour As Integer)
         Dim point As New Vector2(xpos, ypos)
         DrawFilledCircle(point, radius, Colour)
-        Statvalues(5) += 1
     End Sub
 
 
@@ -1895,7 +1894,9 @@ Public Class Tools
         cnr(1) = New Vector2(CInt(XY.X) + Wdth, XY.Y)
         cnr(2) = New Vector2(CInt(XY.X) + Wdth, CInt(XY.Y) + Hgt)
         cnr(3) = New Vector2(XY.X, CInt(XY.Y) + Hgt)
-        If Tilt = Nothing = False Then RotateAroundCenter(cnr, Tilt)
+        If Tilt = Nothing = False Then
+            If Rp = Nothing Then RotateAroundCenter(cnr, Tilt) Else RotatePoints(cnr, New Vector2(Rp.X, Rp.Y), Tilt)
+        End If
         DrawLine(cnr(0), cnr(1), Colour)
         DrawLine(cnr(1), cnr(2), Colour)
         DrawLine(cnr(2), cnr(3), Colour)
@@ -1978,7 +1979,7 @@ Public Class Tools
             StartP = World2Screen(StartP, clip) : EndP = World2Screen(EndP, clip)
             If clip Then Exit Sub
         End If
-        Dim Lenth As Single = Vector3.Distance(StartP, EndP)
+        Dim Lenth As Single = Vector3.Distance(StartP, EndP) : Lenth += 1
         Dim tempxyz As Vector3
         For i As Integer = 0 To Lenth
             tempxyz = Vector3.Lerp(StartP, EndP, CSng(i / Lenth))
@@ -2316,7 +2317,7 @@ Public Class Tools
     End Sub
 
     Private Sub DrawL(ByRef Startp As Vector3, ByRef EndP As Vector3, ByRef Colour As Integer)
-        Dim Lenth As Single = Vector3.Distance(Startp, EndP) : Dim tempxyz As Vector3
+        Dim Lenth As Single = Vector3.Distance(Startp, EndP) + 1 : Dim tempxyz As Vector3
         For i As Integer = 0 To Lenth
             tempxyz = Vector3.Lerp(Startp, EndP, i / Lenth)
             DrawPixel(tempxyz, Colour)
@@ -2500,7 +2501,8 @@ Public Class Tools
     Sub GetFilledShape(Sides As Integer, Radius As Single, ByRef Vertexlst() As Vector3, ByRef p1() As Integer, ByRef p2() As Integer, ByRef p3() As Integer)
         If Sides < 3 Then Sides = 3
         Dim Pnts() As Vertex : GetFilledShape(Sides, Radius, Pnts, p1, p2, p3)
-        For i = 0 To Sides
+        Array.Resize(Vertexlst, Pnts.Length)
+        For i = 0 To Pnts.Length - 1
             Vertexlst(i) = Pnts(i).VLocation
         Next
     End Sub
@@ -2508,18 +2510,19 @@ Public Class Tools
 
     Sub GetFilledShape(Sides As Integer, Radius As Single, ByRef VertexList() As Vertex, ByRef P1() As Integer, ByRef P2() As Integer, ByRef P3() As Integer)
         If Sides < 3 Then Sides = 3
-        Dim center As New Vector3(Radius, Radius, 0)
+        ReDim VertexList(Sides * 3 - 1), P1(Sides - 1), P2(Sides - 1), P3(Sides - 1)
+        Dim center As New Vector3(0, Radius, 0)
         Dim startp As Vector3
         Dim Triangle(2) As Vector3
         Dim temp As Single = CSng(360.01 / Sides)
-        Dim theta As Single = ConvDeg2Rad(temp)
+        Dim theta As Single = ConvDeg2Rad(-temp)
         Dim cnt As Integer = 0
-        For point As Integer = 0 To Sides - 3 Step 3    ' skip by 3, 1 triangle at a time.
-            startp = center : RotatePointAxis(center, Vector3.Zero, New Vector3(0, 0, 0), theta)
-            Triangle(0) = Vector3.Zero : Triangle(1) = startp : Triangle(2) = center
+        For point As Integer = 0 To Sides * 3 - 3 Step 3    ' skip by 3, 1 triangle at a time.
+            startp = center : RotatePointAxis(center, Vector3.Zero, New Vector3(0, 0, 1), theta)
+            Triangle(0) = startp : Triangle(1) = Vector3.Zero : Triangle(2) = center
             VertexList(point).VLocation = Triangle(0) : P1(cnt) = point
-            VertexList(point + 1).VLocation = Triangle(1) : P2(cnt) = point
-            VertexList(point + 2).VLocation = Triangle(2) : P3(cnt) = point
+            VertexList(point + 1).VLocation = Triangle(1) : P2(cnt) = point + 1
+            VertexList(point + 2).VLocation = Triangle(2) : P3(cnt) = point + 2
             cnt += 1
         Next
     End Sub
@@ -2900,7 +2903,7 @@ Public Class Tools
 
 
     Sub DrawTorus(x As Single, y As Single, Z As Double, SegLength As Integer, Height As Integer, sides As Integer, segments As Integer, Colour As Integer, Optional Tilt As Vector3 = Nothing) 'Draws a Torus
-        Dim Location As New Vertex : Location.VLocation = New Vector3(x, y, 0)
+        Dim Location As New Vertex : Location.VLocation = New Vector3(x, y, CSng(Z))
         DrawTorus(Location, SegLength, Height, sides, segments, Colour, Tilt)
     End Sub
 
@@ -2912,7 +2915,7 @@ Public Class Tools
 
 
     Sub DrawTorus(x As Integer, y As Integer, z As Integer, SegLength As Integer, Height As Integer, sides As Integer, segments As Integer, Colour As Integer, Optional Tilt As Vector3 = Nothing) 'Draws a Torus
-        Dim Location As New Vertex : Location.VLocation = New Vector3(x, y, 0)
+        Dim Location As New Vertex : Location.VLocation = New Vector3(x, y, z)
         DrawTorus(Location, SegLength, Height, sides, segments, Colour, Tilt)
     End Sub
 
@@ -2964,7 +2967,7 @@ Public Class Tools
 
     Sub GetTube(Sides As Integer, Segments As Integer, Length As Integer, radius As Integer, ByRef VertexList() As Vector3, ByRef Point1Indexes() As Integer, ByRef Point2Indexes() As Integer, ByRef Point3Indexes() As Integer, Optional Tilt As Vector3 = Nothing, Optional ClosedEnd As Boolean = False)
         Dim v() As Vertex
-        GetTube(Sides, Segments, Length, radius, v, Point1Indexes, Point2Indexes, Point3Indexes)
+        GetTube(Sides, Segments, Length, radius, v, Point1Indexes, Point2Indexes, Point3Indexes, Tilt)
         Array.Resize(VertexList, v.Length)
         For i = 0 To v.Length - 1
             VertexList(i) = v(i).VLocation
@@ -3074,13 +3077,11 @@ Public Class Tools
 
     Sub DrawSplineTube(CntrlPnts() As Vector3, Sides As Integer, Segments As Integer, radius As Single, Colour As Integer)
         If Segments < 1 Then Segments = 1
-        Dim totalTriangles As Integer : Dim Points() As Vector3 : Dim p1(), p2(), p3() As Integer
+        Dim Points() As Vector3 : Dim p1(), p2(), p3() As Integer
         GetSplineTube(CntrlPnts, Sides, Segments, radius, Points, p1, p2, p3)
         Dim vc(2) As Vector3
         'Drawing the slpine
-        totalTriangles = p1.Length \ 3 + (Sides * 3) + Sides
-
-        For n = 0 To totalTriangles
+        For n = 0 To p1.Length - 1
             vc(0) = Points(p1(n))
             vc(1) = Points(p2(n))
             vc(2) = Points(p3(n))
@@ -3401,7 +3402,7 @@ Public Class Tools
         CellsX += 1 : CellsY += 1
         ReDim PointsList(CellsX * CellsY - 1)
         'Triangles: There are 2 Triangles per Square on the grid. = Pnts.Length * 2
-        Dim Bound As Integer = ((CellsX - 1) * (CellsY - 1) * 2 * 3) - 1 'the number of traingle indices in the array
+        Dim Bound As Integer = ((CellsX - 1) * (CellsY - 1) * 2) - 1 'the number of traingle indices in the array
         ReDim Point1Indexes(Bound), Point2Indexes(Bound), Point3Indexes(Bound)
 
         Dim Cnt As Integer = 0
