@@ -109,7 +109,7 @@ Public Class InOut
             fx.Close()
             ' Vertices are not shared between triangles, so 6 vertices give the index triples
             ' (0,1,2) and (3,4,5).
-            For n = 0 To Vertexes.Count - 3 Step 3
+            For n = Vertexes.Count - TriCount * 3 To Vertexes.Count - 3 Step 3
                 Index1.Add(n)
                 Index2.Add(n + 1)
                 Index3.Add(n + 2)
