@@ -1,5 +1,27 @@
 Public Class CanvasTests
     <Fact>
+    Sub EachConstructorGivesACanvasThatMakebmpHandsOut()
+        Dim canvases = {New Tools(30, 20), New Tools(New Size(30, 20)), New Tools(New Rectangle(0, 0, 30, 20)), New Tools(30, 20, False)}
+        For Each c In canvases
+            Dim red As Integer = c.RGB(255, 0, 0)
+            c.DrawPixel(5, 5, red)
+            Dim bmp As Bitmap = Nothing
+            c.Makebmp(bmp)
+            Assert.Equal(New Size(30, 20), bmp.Size)
+            Assert.Equal(Color.FromArgb(255, 255, 0, 0).ToArgb, bmp.GetPixel(5, 20 - 5).ToArgb)
+            Assert.Equal(Color.Black.ToArgb, bmp.GetPixel(6, 6).ToArgb)
+            Dim data(c.GetArraySize - 1) As Integer
+            c.GetImageData(data)
+            Assert.Equal(red, data(5 + 15 * 30))
+        Next
+        Dim argb As Bitmap = Nothing
+        canvases(3).Makebmp(argb)
+        Assert.Equal(Imaging.PixelFormat.Format32bppArgb, argb.PixelFormat)
+        ' Sides below 4 are raised to 4.
+        Assert.Equal(16, New Tools(1, 2).GetArraySize)
+    End Sub
+
+    <Fact>
     Sub FadeImageBlendsEveryPixelTowardTheBackground()
         Dim c As New Tools(50, 40)
         Dim white(c.GetArraySize - 1) As Integer

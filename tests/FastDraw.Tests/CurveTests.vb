@@ -1,4 +1,24 @@
 Public Class CurveTests
+    <Fact>
+    Sub CurveAndBezierRunFromStartToEndThroughTheirControlPoints()
+        Dim c As New Tools(200, 200)
+        Dim curve(4) As Vector2, bezier(4) As Vector3
+        c.GetCurve(4, New Vector2(20, 20), New Vector2(100, 180), New Vector2(180, 20), curve)
+        c.GetBezier(4, New Vector3(20, 20, 0), New Vector3(20, 180, 0), New Vector3(180, 180, 0), New Vector3(180, 20, 8), bezier)
+        ' Quadratic at t = 0.5: (S + 2C + E) / 4. Cubic: (S + 3C1 + 3C2 + E) / 8.
+        Assert.Equal({New Vector2(20, 20), New Vector2(100, 100), New Vector2(180, 20)}, {curve(0), curve(2), curve(4)})
+        Assert.Equal({New Vector3(20, 20, 0), New Vector3(100, 140, 1), New Vector3(180, 20, 8)}, {bezier(0), bezier(2), bezier(4)})
+        Dim drawnCurve As New Tools(200, 200), drawnBezier As New Tools(200, 200)
+        drawnCurve.DrawCurve(8, 20, 20, 100, 180, 180, 20, &HFFFFFF)
+        drawnBezier.DrawBezier(8, 20, 20, 20, 180, 180, 180, 180, 20, &HFFFFFF)
+        For Each p In {New Point(20, 20), New Point(100, 100), New Point(180, 20)}
+            Assert.Contains(p, Drawn(drawnCurve))
+        Next
+        For Each p In {New Point(20, 20), New Point(100, 140), New Point(180, 20)}
+            Assert.Contains(p, Drawn(drawnBezier))
+        Next
+    End Sub
+
     ''' <summary>Four control points on a line: the curve through them stays on it.</summary>
     Private Shared ReadOnly Xs As Integer() = {20, 73, 126, 180}
 
