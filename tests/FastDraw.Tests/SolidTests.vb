@@ -15,16 +15,20 @@ Public Class SolidTests
                 Sub(c) c.DrawPathTube(path, 6, 10, &HFFFFFF)}
     End Function
 
+    Private Shared Sub AssertDrawnRoundTheMiddle(c As Tools, solid As Integer, least As Integer)
+        Dim pts = Drawn(c)
+        Assert.True(pts.Count > least, "solid " & solid & " drew " & pts.Count & " pixels")
+        ' A torus lies beside its place: its tube, not its hole, passes through it.
+        Assert.True(Vector2.Distance(Centre(pts), New Vector2(100, 100)) < 35, "solid " & solid & " centred at " & Centre(pts).ToString)
+    End Sub
+
     <Fact>
     Sub SolidsDrawRoundTheirPlace()
         Dim solid = Solids(0)
         For i = 0 To solid.Length - 1
             Dim c As New Tools(200, 200)
             solid(i)(c)
-            Dim pts = Drawn(c)
-            Assert.True(pts.Count > 300, "solid " & i & " drew " & pts.Count & " pixels")
-            ' A torus lies beside its place: its tube, not its hole, passes through it.
-            Assert.True(Vector2.Distance(Centre(pts), New Vector2(100, 100)) < 35, "solid " & i & " centred at " & Centre(pts).ToString)
+            AssertDrawnRoundTheMiddle(c, i, 300)
         Next
     End Sub
 
@@ -35,9 +39,8 @@ Public Class SolidTests
             Dim c As New Tools(200, 200) With {.UsePerspective = True}
             c.SetCamPosition(100, 100, -800)
             solid(i)(c)
-            Dim pts = Drawn(c)
-            Assert.True(pts.Count > 100, "solid " & i & " drew " & pts.Count & " pixels")
-            Assert.True(Vector2.Distance(Centre(pts), New Vector2(100, 100)) < 35, "solid " & i & " centred at " & Centre(pts).ToString)
+            AssertDrawnRoundTheMiddle(c, i, 100)
+            ' Moved past the solids, the camera sees none of them.
             c.ClearImage()
             c.SetCamZ(200)
             solid(i)(c)
