@@ -1734,7 +1734,7 @@ Public Class Tools
         Dim p = UsePerspective
         Dim z = UseZBuffer
         UseZBuffer = False : UsePerspective = False
-        Dim v3 As New Vector3 With {.X = Location.X, .Y = Location.Y, .Z = Location.Y}
+        Dim v3 As New Vector3 With {.X = Location.X, .Y = Location.Y, .Z = 0}
         DrawFilledPie(v3, Radius, Slice, Colour, Tilt)
         UsePerspective = p : UseZBuffer = z
     End Sub
@@ -3167,7 +3167,7 @@ Public Class Tools
     ''' One ring per control point: every Sides + 1 vertices, d2 moves to the next point.
     ''' </summary>
     Sub GetPathTube(CntrolPoints() As Vector3, Sides As Integer, radius As Single, ByRef Points() As Vector3, ByRef P1I() As Integer, ByRef P2I() As Integer, ByRef P3I() As Integer)
-        GetTube(Sides, CntrolPoints.Length - 1, 1000, CInt(radius), Points, P1I, P2I, P3I)
+        GetTube(Sides, CntrolPoints.Length - 1, 10, CInt(radius), Points, P1I, P2I, P3I)
         Dim d0 As Integer = 0 : Dim d2 As Integer = 0
         For i = 0 To Points.Length - 1
             Points(i) += CntrolPoints(d2)
@@ -3290,7 +3290,7 @@ Public Class Tools
         Next
         TempV.VLocation = Vector3.Zero : tempvertexes.Add(TempV)
         P3 = tempvertexes(0).VLocation : P3.Y += Height : TempV.VLocation = P3 : tempvertexes.Add(TempV)
-        Dim midpoint As New Vector3(Radius, CInt(Height \ 3), Radius) 'Offset the shape to center the model on the location point
+        Dim midpoint As New Vector3(Radius, CInt(Height \ 3), 0) 'Offset the shape to center the model on the location point
         Array.Resize(Point1Indexes, tempvertexes.Count * 2)
         Array.Resize(Point2Indexes, tempvertexes.Count * 2)
         Array.Resize(Point3Indexes, tempvertexes.Count * 2)
@@ -3500,7 +3500,7 @@ Public Class Tools
                     Dim ambientComponent As Vector3 = ambient * Light.Ambient
                     Dim diffuseComponent As Vector3 = diffuse * Light.Diffuse * diffuseFactor
                     Dim specularComponent As Vector3 = specular * Light.Specular * specularFactor
-                    Colour = ambientComponent + diffuseComponent + specularComponent
+                    Colour += ambientComponent + diffuseComponent + specularComponent
                 End If
             End If
         Next
@@ -3533,7 +3533,7 @@ Public Class Tools
                 Dim ambientComponent As Vector3 = ambient * Light.Ambient
                 Dim diffuseComponent As Vector3 = diffuse * Light.Diffuse * diffuseFactor
                 Dim specularComponent As Vector3 = specular * Light.Specular * specularFactor
-                ColorOut = ambientComponent + diffuseComponent + specularComponent
+                ColorOut += ambientComponent + diffuseComponent + specularComponent
             End If
         Next
         ' Blend the colors from all light sources
@@ -3577,16 +3577,17 @@ Public Class Tools
 
 
     ''' <summary>
-    ''' Must be called after any change to CameraPos, CameraPitch, CameraYaw, CameraFOV,
+    ''' Must be called after any change to CameraPos, CameraPitch, CameraYaw, CameraRoll, CameraFOV,
     ''' ClipDistNear or ClipDistFar. These are public fields, and assigning them directly leaves the
     ''' cached matrices stale. The Set* methods call this themselves.
     ''' </summary>
     Sub SetCamera() 'Sets the camera FOV and aspect ratio for the scene.
-        ' In System.Numerics row-vector order, Rx * Ry applies pitch first, then yaw.
-        CamRotationMatrix = Matrix4x4.CreateRotationX(CameraPitch) * Matrix4x4.CreateRotationY(CameraYaw)
+        ' In System.Numerics row-vector order, Rz * Rx * Ry applies roll about the forward axis first,
+        ' then pitch, then yaw.
+        CamRotationMatrix = Matrix4x4.CreateRotationZ(CameraRoll) * Matrix4x4.CreateRotationX(CameraPitch) * Matrix4x4.CreateRotationY(CameraYaw)
         CameraForward = Vector3.Transform(Vector3.UnitZ, CamRotationMatrix)
         CameraRight = Vector3.Transform(Vector3.UnitX, CamRotationMatrix)
-        ' With zero pitch and yaw, Right is (1,0,0) and Forward is (0,0,1), so this cross product
+        ' With zero roll, pitch and yaw, Right is (1,0,0) and Forward is (0,0,1), so this cross product
         ' is (0,-1,0).
         CameraUp = Vector3.Cross(CameraRight, CameraForward)
         ' The target is one unit along Forward, e.g. (0,0,101) for the default position with no
@@ -3637,7 +3638,7 @@ Public Class Tools
         ' w = 1 so the translation part of the matrix applies.
         Dim projectedPosition As Vector4 = Vector4.Transform(New Vector4(Worldpoint, 1.0F), ViewProjectionMatrix)
         ' Clipping
-        If projectedPosition.Z < -projectedPosition.W + ClipDistNear OrElse projectedPosition.Z > projectedPosition.W + ClipDistFar Then
+        If projectedPosition.Z < -projectedPosition.W + ClipDistNear OrElse projectedPosition.Z > projectedPosition.W Then
             clip = True : Return Nothing
         End If
         ' Perspective divide get screen deviders

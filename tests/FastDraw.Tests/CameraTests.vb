@@ -8,12 +8,14 @@ Public Class CameraTests
 
     <Fact>
     Sub CameraSeesWhatIsInFrontOfItAndClipsTheRest()
-        Dim c As New Tools(200, 200)
+        Dim c As New Tools(200, 200) With {.ClipDistFar = 2000}
         c.SetCamPosition(100, 100, -800)
         Dim s = Seen(c, New Vector3(100, 100, 50))
+        Seen(c, New Vector3(100, 100, 1150))
         Assert.Equal(100, s.X, 2)
         Assert.Equal(100, s.Y, 2)
-        For Each hidden In {New Vector3(100, 100, -1000), New Vector3(100, 100, -750)}
+        ' Behind the camera, nearer than ClipDistNear, and past ClipDistFar.
+        For Each hidden In {New Vector3(100, 100, -1000), New Vector3(100, 100, -750), New Vector3(100, 100, 1250)}
             Dim clip As Boolean = False
             Assert.Equal(Vector3.Zero, c.World2Screen(hidden, clip))
             Assert.True(clip, hidden.ToString & " was not clipped")
@@ -39,6 +41,7 @@ Public Class CameraTests
             ("position, Single", Sub(c) c.SetCamPosition(150.0!, 100.0!, -800.0!), Function(a, b) b.X < a.X),
             ("yaw", Sub(c) c.SetCamYaw(0.1!), Function(a, b) Math.Abs(b.X - a.X) > 10),
             ("pitch", Sub(c) c.SetCamPitch(0.1!), Function(a, b) Math.Abs(b.Y - a.Y) > 10),
+            ("roll", Sub(c) c.SetCamRoll(0.5!), Function(a, b) Vector2.Distance(New Vector2(a.X, a.Y), New Vector2(b.X, b.Y)) > 2),
             ("wider view", Sub(c) c.SetCamFov(1.2!), Function(a, b) b.X < a.X)}
         For Each m In moves
             Dim c As New Tools(200, 200)

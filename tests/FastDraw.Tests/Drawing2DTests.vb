@@ -31,6 +31,21 @@ Public Class Drawing2DTests
     End Sub
 
     <Fact>
+    Sub FlatPieLiesAtDepthZero()
+        Dim pictures As New List(Of Integer())
+        For Each draw As Action(Of Tools) In {Sub(c) c.DrawFilledPie(New Vector2(100, 150), 40, 300, &HFF00), Sub(c) c.DrawFilledPie(New Vector3(100, 150, 0), 40, 300, &HFF00)}
+            Dim c As New Tools(200, 200) With {.UseLight = True}
+            c.MakeMaterial(Vector3.One, Vector3.One, Vector3.Zero, 1)
+            c.MakeLight(0, True, New Vector3(100, 100, -300), New Vector3(0, 0.2, 0), New Vector3(0, 0.2, 0), Vector3.Zero, 1, 0, 0.00001)
+            draw(c)
+            Dim picture(c.GetArraySize - 1) As Integer
+            c.GetImageData(picture)
+            pictures.Add(picture)
+        Next
+        Assert.Equal(pictures(1), pictures(0))
+    End Sub
+
+    <Fact>
     Sub WideLinesFillTheirWidth()
         Dim c As New Tools(200, 200) With {.LineWidth = 5}
         c.DrawLine(New Vector2(20, 100), New Vector2(180, 100), &HFFFFFF)

@@ -47,6 +47,9 @@ Public Class GeometryTests
         Dim cone(10) As Vector3
         c.GetCone(8, 10, 30, cone, p1, p2, p3)
         Assert.Equal(New Vector3(0, 30, 0), cone(10) - cone(0))
+        ' Centred on its place across the base.
+        Assert.Equal(0, cone.Min(Function(x) x.X) + cone.Max(Function(x) x.X), 3)
+        Assert.Equal(0, cone.Min(Function(x) x.Z) + cone.Max(Function(x) x.Z), 3)
         Assert.All(cone.Skip(1).Take(9), Sub(x) Assert.Equal(10, Vector3.Distance(x, cone(0)), 3))
         AllIndexesIn(11, p1.Length, p1, p2, p3)
 
@@ -71,11 +74,13 @@ Public Class GeometryTests
         c.GetBezierTube(path(0), path(3), path(1), path(2), 6, 8, 5, v, p1, p2, p3) : tubes.Add((bezier, v.ToArray))
         c.GetSplineTube(path, 6, 4, 5, v, p1, p2, p3) : tubes.Add((spline, v.ToArray))
         For Each t In tubes
-            ' Each ring lies in a plane of its own depth, so only X and Y follow the curve.
+            ' Each ring lies in a plane of its own depth, a few units past its point's, so X and Y
+            ' follow the curve exactly and Z nearly.
             Dim rings = RingCentres(t.Points, 6)
             Assert.Equal(t.Centres.Length, rings.Length)
             For k = 0 To rings.Length - 1
                 Assert.True(Vector2.Distance(New Vector2(t.Centres(k).X, t.Centres(k).Y), New Vector2(rings(k).X, rings(k).Y)) < 0.01)
+                Assert.InRange(rings(k).Z - t.Centres(k).Z, 0, 20)
             Next
         Next
     End Sub

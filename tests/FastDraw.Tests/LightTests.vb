@@ -24,6 +24,16 @@ Public Class LightTests
     End Sub
 
     <Fact>
+    Sub UnattenuatedLightsAddUp()
+        Dim c As New Tools(10, 10)
+        c.MakeMaterial(Vector3.One, Vector3.Zero, Vector3.Zero, 1)
+        c.MakeLight(1, True, New Vector3(0, 0, 100), New Vector3(1, 0, 0), Vector3.Zero, Vector3.Zero)
+        c.MakeLight(1, True, New Vector3(0, 0, 100), New Vector3(0, 1, 0), Vector3.Zero, Vector3.Zero)
+        Assert.Equal(c.RGB(255, 255, 0), c.PhongLight(Vector3.Zero, Vector3.UnitZ, c.MaterialList(0)))
+        Assert.Equal(c.RGB(255, 255, 0), c.PhongDirectionallight(Vector3.Zero, Vector3.UnitZ, c.MaterialList(0)))
+    End Sub
+
+    <Fact>
     Sub LightAndMaterialSettersAndGettersAgree()
         Dim c As New Tools(10, 10)
         c.MakeLightRGB(1, True, New Vector3(1, 2, 3), New Vector3(255, 0, 0), New Vector3(0, 255, 0), New Vector3(0, 0, 255))
