@@ -230,9 +230,10 @@ Public Class Form1
 
 
                                       around.Y = -150 + SimplexNoise.Noise.CalcPixel3D((grid(f).X + perlin.X), (grid(f).Y + perlin.Y), (grid(f).Z + perlin.Z + p), pchange)
-                                      ' Depth includes count, which grows every tick. Rotations
-                                      ' built from around.Z therefore keep turning.
-                                      around.Z = around.Y + perlin.Y + count + 5000
+                                      ' Depth includes count Mod 360, so the rotations built from
+                                      ' around.Z (in degrees) keep turning every tick while the
+                                      ' shapes stay at the depth the lights are placed for.
+                                      around.Z = around.Y + perlin.Y + count Mod 360 + 5000
                                           'going goldberg style and only updating the perlin noise every 2 onscreen frames gives an extra 10 millisec boost in the loop the result was not as pleasant though.
                                           Select Case shape
                                               Case 0 'cube shapes to play with.

@@ -28,6 +28,18 @@ Public Class WaveyTests
         End Try
     End Sub
 
+    ''' <summary>The pixels, on every third row and column, whose brightest channel reaches least.</summary>
+    Private Shared Function BrightPixels(bmp As Bitmap, least As Integer) As Integer
+        Dim n As Integer = 0
+        For y = 0 To bmp.Height - 1 Step 3
+            For x = 0 To bmp.Width - 1 Step 3
+                Dim p = bmp.GetPixel(x, y)
+                If Math.Max(p.R, Math.Max(p.G, p.B)) >= least Then n += 1
+            Next
+        Next
+        Return n
+    End Function
+
     <Fact>
     Sub TimerTickDrawsTheWave()
         WithForm1(Sub(f)
@@ -36,14 +48,26 @@ Public Class WaveyTests
                       Do While f.PictureBox1.BackgroundImage Is Nothing AndAlso sw.ElapsedMilliseconds < 30000
                           Application.DoEvents()
                       Loop
-                      Dim bmp = CType(f.PictureBox1.BackgroundImage, Bitmap)
-                      Dim lit As Integer = 0
-                      For y = 0 To bmp.Height - 1 Step 3
-                          For x = 0 To bmp.Width - 1 Step 3
-                              If (bmp.GetPixel(x, y).ToArgb And &HFFFFFF) <> 0 Then lit += 1
-                          Next
-                      Next
+                      Dim lit = BrightPixels(CType(f.PictureBox1.BackgroundImage, Bitmap), 1)
                       Assert.True(lit > 50, "lit pixels: " & lit)
+                  End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' count grows by the wave step every tick; the shapes must stay where the lights reach them.
+    ''' </summary>
+    <Fact>
+    Sub WaveStaysLitAsTheTicksAddUp()
+        WithForm1(Sub(f)
+                      Forms.Form2.TrackBar1.Value = Forms.Form2.TrackBar1.Maximum
+                      Forms.Form2.HScrollBar3.Value = Forms.Form2.HScrollBar3.Maximum
+                      Dim count = GetType(Global.Wavey.Form1).GetField("count", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                      Dim sw = Stopwatch.StartNew
+                      Do While CInt(count.GetValue(f)) < 4000 AndAlso sw.ElapsedMilliseconds < 120000
+                          Application.DoEvents()
+                      Loop
+                      Dim lit = BrightPixels(CType(f.PictureBox1.BackgroundImage, Bitmap), 64)
+                      Assert.True(lit > 50, "bright pixels at count " & CInt(count.GetValue(f)) & ": " & lit)
                   End Sub)
     End Sub
 
