@@ -3577,18 +3577,18 @@ Public Class Tools
 
 
     ''' <summary>
-    ''' Must be called after any change to CameraPos, CameraPitch, CameraYaw, CameraRoll, CameraFOV,
-    ''' ClipDistNear or ClipDistFar. These are public fields, and assigning them directly leaves the
-    ''' cached matrices stale. The Set* methods call this themselves.
+    ''' Must be called after any change to CameraPos, CameraPitch, CameraYaw, CameraRoll,
+    ''' CameraFOV, ClipDistNear or ClipDistFar. These are public fields, and assigning them directly
+    ''' leaves the cached matrices stale. The Set* methods call this themselves.
     ''' </summary>
     Sub SetCamera() 'Sets the camera FOV and aspect ratio for the scene.
-        ' In System.Numerics row-vector order, Rz * Rx * Ry applies roll about the forward axis first,
-        ' then pitch, then yaw.
+        ' In System.Numerics row-vector order, Rz * Rx * Ry applies roll about the forward axis
+        ' first, then pitch, then yaw.
         CamRotationMatrix = Matrix4x4.CreateRotationZ(CameraRoll) * Matrix4x4.CreateRotationX(CameraPitch) * Matrix4x4.CreateRotationY(CameraYaw)
         CameraForward = Vector3.Transform(Vector3.UnitZ, CamRotationMatrix)
         CameraRight = Vector3.Transform(Vector3.UnitX, CamRotationMatrix)
-        ' With zero roll, pitch and yaw, Right is (1,0,0) and Forward is (0,0,1), so this cross product
-        ' is (0,-1,0).
+        ' With zero roll, pitch and yaw, Right is (1,0,0) and Forward is (0,0,1), so this cross
+        ' product is (0,-1,0).
         CameraUp = Vector3.Cross(CameraRight, CameraForward)
         ' The target is one unit along Forward, e.g. (0,0,101) for the default position with no
         ' rotation.

@@ -11,9 +11,9 @@ Public Class CameraTests
         Dim c As New Tools(200, 200) With {.ClipDistFar = 2000}
         c.SetCamPosition(100, 100, -800)
         Dim s = Seen(c, New Vector3(100, 100, 50))
-        Seen(c, New Vector3(100, 100, 1150))
         Assert.Equal(100, s.X, 2)
         Assert.Equal(100, s.Y, 2)
+        Seen(c, New Vector3(100, 100, 1150))
         ' Behind the camera, nearer than ClipDistNear, and past ClipDistFar.
         For Each hidden In {New Vector3(100, 100, -1000), New Vector3(100, 100, -750), New Vector3(100, 100, 1250)}
             Dim clip As Boolean = False

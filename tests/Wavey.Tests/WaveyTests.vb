@@ -59,6 +59,7 @@ Public Class WaveyTests
     <Fact>
     Sub WaveStaysLitAsTheTicksAddUp()
         WithForm1(Sub(f)
+                      ' The coarsest grid draws fewest shapes, so the ticks come fastest.
                       Forms.Form2.TrackBar1.Value = Forms.Form2.TrackBar1.Maximum
                       Forms.Form2.HScrollBar3.Value = Forms.Form2.HScrollBar3.Maximum
                       Dim count = GetType(Global.Wavey.Form1).GetField("count", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
