@@ -67,7 +67,7 @@ Public Class InOut
             ' each 50-byte record.
             Dim fileheader(hlength) As Byte
             Dim TriCount As Integer
-            Dim fx As IO.Stream = IO.File.Open(fn, IO.FileMode.Open)
+            Dim fx As IO.Stream = IO.File.Open(fn, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             fx.Read(fileheader, 0, hlength)
             Dim fString As String = Nothing
             For n = 0 To 79

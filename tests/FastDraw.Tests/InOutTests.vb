@@ -33,6 +33,11 @@ Public Class InOutTests
         ' GetSTL leaves nothing behind in the buffer.
         stl.GetBuffer(v, p1, p2, p3)
         Assert.Empty(v)
+        ' A file another reader holds open still loads.
+        Using IO.File.OpenRead(file)
+            stl.GetSTL(file, v, p1, p2, p3)
+        End Using
+        Assert.Equal(6, v.Length)
         IO.File.Delete(file)
     End Sub
 
