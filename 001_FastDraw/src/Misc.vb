@@ -258,12 +258,16 @@ Public Class Misc
 
         ''' <summary>
         ''' Each point becomes the vector part of a quaternion with W = 1. The interpolated
-        ''' quaternion's vector part is returned and its W is dropped.
+        ''' quaternion's vector part is returned and its W is dropped. Where the two quaternions'
+        ''' dot product is negative, Quaternion.Slerp would negate one of them, so the points are
+        ''' lerped instead (for example -5 to 5 at 0.5 gives 0, not -5). The other overloads do
+        ''' the same.
         ''' </summary>
         Public Function Slerp(ByVal PointA As Vector3, ByVal PointB As Vector3, ByVal Amount As Single) As Vector3
             Dim tmpu As Quaternion
             Dim tmpv As New Quaternion(PointA, 1)
             Dim tmpw As New Quaternion(PointB, 1)
+            If Quaternion.Dot(tmpv, tmpw) < 0 Then Return Vector3.Lerp(PointA, PointB, Amount)
             tmpu = Quaternion.Slerp(tmpv, tmpw, Amount)
             ' The function name acts as the return variable. It starts at zero and is filled field
             ' by field.
@@ -278,6 +282,7 @@ Public Class Misc
             Dim tmpu As Quaternion
             Dim tmpv As New Quaternion(v1, 1)
             Dim tmpw As New Quaternion(v2, 1)
+            If Quaternion.Dot(tmpv, tmpw) < 0 Then Return Vector2.Lerp(PointA, PointB, Amount)
             tmpu = Quaternion.Slerp(tmpv, tmpw, Amount)
             Slerp.X = tmpu.X
             Slerp.Y = tmpu.Y
@@ -292,6 +297,7 @@ Public Class Misc
             Dim v2 As New Vector3(PointB, 0, 0)
             Dim tmpv As New Quaternion(v1, 1)
             Dim tmpw As New Quaternion(v2, 1)
+            If Quaternion.Dot(tmpv, tmpw) < 0 Then Return Lerp(PointA, PointB, Amount)
             tmpu = Quaternion.Slerp(tmpv, tmpw, Amount)
             Return tmpu.X
         End Function
@@ -301,6 +307,7 @@ Public Class Misc
             Dim tmpu As Quaternion
             Dim tmpv As New Quaternion(v1, 1)
             Dim tmpw As New Quaternion(v2, 1)
+            If Quaternion.Dot(tmpv, tmpw) < 0 Then Return Lerp(PointA, PointB, Amount)
             tmpu = Quaternion.Slerp(tmpv, tmpw, Amount)
             Slerp = CInt(tmpu.X)
         End Function

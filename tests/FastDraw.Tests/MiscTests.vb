@@ -19,6 +19,8 @@ Public Class MiscTests
         Assert.Equal(2, m.Lerp(0, 5, 0.5!))
         Assert.Equal(New Vector3(1, 2, 3), m.Slerp(New Vector3(1, 2, 3), New Vector3(4, 5, 6), 0))
         Assert.Equal(New Vector3(4, 5, 6), m.Slerp(New Vector3(1, 2, 3), New Vector3(4, 5, 6), 1))
+        ' Points either side of the origin meet halfway, not back at the start.
+        Assert.Equal({0.0!, 0.0!}, {m.Slerp(-5.0!, 5.0!, 0.5!), m.Slerp(New Vector3(-5, 1, 0), New Vector3(5, -1, 0), 0.5!).Length})
         ' Clockwise from +Y: +X is a quarter turn, -Y half, +Y a whole one.
         Assert.Equal({1.5708, 3.14159, 6.28319}, {New Vector2(1, 0), New Vector2(0, -1), New Vector2(0, 1)}.Select(Function(e) Math.Round(m.LineAngle_XY(Vector2.Zero, e), 5)))
         ' LineAngles gives the same angle in the xy, yz and xz planes.
