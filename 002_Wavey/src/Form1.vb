@@ -184,9 +184,9 @@ Public Class Form1
         Dim sw As New Stopwatch
         sw.Start()
         ' gridtilt moves 0.01 degrees per tick toward gt, and each step rebuilds the whole mesh
-        ' through SetDisplay.
+        ' through SetDisplay. It stops within 0.1 degrees of gt.
         If Gshape = 0 Then
-            If gridtilt <> gt Then
+            If Math.Abs(gridtilt - gt) > 0.1 Then
                 If gridtilt < gt - 0.1 Then
                     gridtilt += 0.01
                 ElseIf gridtilt > gt - 0.1 Then
@@ -329,12 +329,12 @@ Public Class Form1
         Mb1 = rng.Next(1001) / 1000
         spec = New Vector3(rng.Next(1001) / 1000, rng.Next(1001) / 1000, rng.Next(1001) / 1000)
         If Gshape = 0 Then
-            ' Random.Next(min, max) throws when max < min, so this needs a PictureBox at least
-            ' 1200 px wide (-600 <= Width-1800).
-            Lighttarg = New Vector3(rng.Next(-600, PictureBox1.Width - 1800), rng.Next(PictureBox1.Height), rng.Next(4200, 5600))
+            ' Random.Next(min, max) throws when max < min, so below 1200 px (Width-1800 < -600)
+            ' the range closes to -600.
+            Lighttarg = New Vector3(rng.Next(-600, Math.Max(-600, PictureBox1.Width - 1800)), rng.Next(PictureBox1.Height), rng.Next(4200, 5600))
             Lighttarg1 = New Vector3(rng.Next(CInt(PictureBox1.Width * 0.8)), rng.Next(PictureBox1.Height), rng.Next(3600, 5200))
         Else
-            Lighttarg = New Vector3(rng.Next(-600, PictureBox1.Width - 1800), rng.Next(PictureBox1.Height), rng.Next(4200, 6600))
+            Lighttarg = New Vector3(rng.Next(-600, Math.Max(-600, PictureBox1.Width - 1800)), rng.Next(PictureBox1.Height), rng.Next(4200, 6600))
             Lighttarg1 = New Vector3(rng.Next(CInt(PictureBox1.Width * 0.8)), rng.Next(PictureBox1.Height), rng.Next(3600, 6200))
         End If
 

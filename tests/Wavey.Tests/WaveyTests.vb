@@ -62,7 +62,7 @@ Public Class WaveyTests
                       ' The coarsest grid draws fewest shapes, so the ticks come fastest.
                       Forms.Form2.TrackBar1.Value = Forms.Form2.TrackBar1.Maximum
                       Forms.Form2.HScrollBar3.Value = Forms.Form2.HScrollBar3.Maximum
-                      Dim count = GetType(Global.Wavey.Form1).GetField("count", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                      Dim count = Field("count")
                       Dim sw = Stopwatch.StartNew
                       Do While CInt(count.GetValue(f)) < 4000 AndAlso sw.ElapsedMilliseconds < 120000
                           Application.DoEvents()
@@ -72,14 +72,47 @@ Public Class WaveyTests
                   End Sub)
     End Sub
 
+    Private Shared Function Field(name As String) As Reflection.FieldInfo
+        Return GetType(Global.Wavey.Form1).GetField(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+    End Function
+
+    Private Shared Sub Tick(f As Global.Wavey.Form1, timer As String)
+        GetType(Global.Wavey.Form1).GetMethod(timer & "_Tick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, EventArgs.Empty})
+    End Sub
+
+    ''' <summary>
+    ''' Timer2 gives the flat mesh a new tilt; Timer1 eases toward it and then leaves the mesh be.
+    ''' </summary>
+    <Fact>
+    Sub FlatMeshSettlesOnANewTilt()
+        WithForm1(Sub(f)
+                      Forms.Form2.TrackBar1.Value = Forms.Form2.TrackBar1.Maximum
+                      Forms.Form2.ListBox2.SelectedIndex = 0
+                      Field("gt").SetValue(f, CSng(Field("gridtilt").GetValue(f)) + 0.15!)
+                      For i = 1 To 10 : Tick(f, "Timer1") : Next
+                      Dim settled = Field("grid").GetValue(f)
+                      Tick(f, "Timer1") : Tick(f, "Timer1")
+                      Assert.Same(settled, Field("grid").GetValue(f))
+                  End Sub)
+    End Sub
+
+    <Fact>
+    Sub LightTargetsFitANarrowScreen()
+        WithForm1(Sub(f)
+                      f.PictureBox1.Width = 1000
+                      Tick(f, "Timer2")
+                      Assert.Equal(-600, CType(Field("Lighttarg").GetValue(f), Vector3).X)
+                  End Sub)
+    End Sub
+
     <Fact>
     Sub EachGridChoiceBuildsItsOwnGrid()
         WithForm1(Sub(f)
-                      Dim field = GetType(Global.Wavey.Form1).GetField("grid", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                      Dim grid = Field("grid")
                       Dim grids As New List(Of Vector3())
                       For i = 0 To Forms.Form2.ListBox2.Items.Count - 1
                           Forms.Form2.ListBox2.SelectedIndex = i
-                          grids.Add(CType(field.GetValue(f), Vector3()).ToArray)
+                          grids.Add(CType(grid.GetValue(f), Vector3()).ToArray)
                       Next
                       Assert.Equal(4, grids.Count)
                       For i = 0 To 3
