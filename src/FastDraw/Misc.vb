@@ -113,8 +113,8 @@ Public Class Misc
         ''' Integer inputs become Single. Magnitudes above 16,777,216 may not be exact.
         ''' </summary>
         Public Function DotProduct(ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer) As Single
-            Dim xy1 As New Vector2(CSng(x1), CSng(y1))
-            Dim xy2 As New Vector2(CSng(x2), CSng(y2))
+            Dim xy1 As New Vector2(x1, y1)
+            Dim xy2 As New Vector2(x2, y2)
             Dim dp As Single = Vector2.Dot(xy1, xy2)
             Return dp
         End Function
@@ -126,14 +126,14 @@ Public Class Misc
             Return dp
         End Function
         Public Function DotProduct(ByVal xy1 As Point, ByVal xy2 As Point) As Single
-            Dim xy11 As New Vector2(CSng(xy1.X), CSng(xy1.Y))
-            Dim xy22 As New Vector2(CSng(xy2.X), CSng(xy2.Y))
+            Dim xy11 As New Vector2(xy1.X, xy1.Y)
+            Dim xy22 As New Vector2(xy2.X, xy2.Y)
             Dim dp As Single = Vector2.Dot(xy11, xy22)
             Return dp
         End Function
         Public Function DotProduct(ByVal xy1 As PointF, ByVal xy2 As Point) As Single
             Dim xy11 As New Vector2(xy1.X, xy1.Y)
-            Dim xy22 As New Vector2(CSng(xy2.X), CSng(xy2.Y))
+            Dim xy22 As New Vector2(xy2.X, xy2.Y)
             Dim dp As Single = Vector2.Dot(xy11, xy22)
             Return dp
         End Function
@@ -143,8 +143,8 @@ Public Class Misc
         ''' </summary>
         Public Function Crossproduct(ByVal x1 As Integer, ByVal y1 As Integer, ByVal z1 As Integer,
                                             ByVal x2 As Integer, ByVal y2 As Integer, ByVal z2 As Integer) As Vector3
-            Dim xyz1 As New Vector3(CSng(x1), CSng(y1), CSng(z1))
-            Dim xyz2 As New Vector3(CSng(x2), CSng(y2), CSng(z2))
+            Dim xyz1 As New Vector3(x1, y1, z1)
+            Dim xyz2 As New Vector3(x2, y2, z2)
             Dim xp As Vector3 = Vector3.Cross(xyz1, xyz2)
             Return xp
         End Function
@@ -374,7 +374,7 @@ Public Class Misc
                 centr += Vect(n).VLocation
             Next
             ' An empty array makes this 0 / 0, which is NaN. The loop below then touches nothing.
-            centr /= CSng(Vect.Length)
+            centr /= Vect.Length
             For n = 0 To Vect.Length - 1
                 Vect(n).VLocation = (Vect(n).VLocation - centr) * Scaler + centr
             Next
@@ -385,7 +385,7 @@ Public Class Misc
             For n = 0 To Vect.Length - 1
                 centr += Vect(n)
             Next
-            centr /= CSng(Vect.Length)
+            centr /= Vect.Length
             For n = 0 To Vect.Length - 1
                 Vect(n) = (Vect(n) - centr) * Scaler + centr
             Next
@@ -417,15 +417,15 @@ Public Class Misc
             Dim EndP2 As Vector2 = Nothing
             EndP2.X = EndP.X
             EndP2.Y = EndP.Y
-            LineAngle.X = CSng(LineAngle_XY(StartP2, EndP2))
+            LineAngle.X = LineAngle_XY(StartP2, EndP2)
             StartP2.Y = StartP.Z
             EndP2.Y = EndP.Z
-            LineAngle.Z = CSng(LineAngle_XY(StartP2, EndP2))
+            LineAngle.Z = LineAngle_XY(StartP2, EndP2)
             ' This relies on StartP2.Y and EndP2.Y already holding Z from the step above.
             ' Reordering these blocks would pair the wrong coordinates.
             StartP2.X = StartP.Y
             EndP2.X = EndP.Y
-            LineAngle.Y = CSng(LineAngle_XY(StartP2, EndP2))
+            LineAngle.Y = LineAngle_XY(StartP2, EndP2)
             Return LineAngle
         End Function
 
@@ -683,8 +683,8 @@ Public Class Misc
         End Sub
 
         Public Sub RotatePointAxis(ByRef Point As Point, ByVal RotationCenter As Point, ByRef Axis As Vector3, ByVal angle As Single)
-            Dim pnt3 As New Vector3(CSng(Point.X), CSng(Point.Y), 0)
-            Dim center3 As New Vector3(CSng(RotationCenter.X), CSng(RotationCenter.Y), 0)
+            Dim pnt3 As New Vector3(Point.X, Point.Y, 0)
+            Dim center3 As New Vector3(RotationCenter.X, RotationCenter.Y, 0)
             Dim rotation As Quaternion = Quaternion.CreateFromAxisAngle(Axis, angle)
             pnt3 -= center3
             pnt3 = Vector3.Transform(pnt3, rotation)
@@ -694,8 +694,8 @@ Public Class Misc
         End Sub
 
         Public Sub RotatePointAxis(ByRef Point As PointF, ByVal RotationCenter As PointF, ByRef Axis As Vector3, ByVal angle As Single)
-            Dim pnt3 As New Vector3(CSng(Point.X), CSng(Point.Y), 0)
-            Dim center3 As New Vector3(CSng(RotationCenter.X), CSng(RotationCenter.Y), 0)
+            Dim pnt3 As New Vector3(Point.X, Point.Y, 0)
+            Dim center3 As New Vector3(RotationCenter.X, RotationCenter.Y, 0)
             Dim rotation As Quaternion = Quaternion.CreateFromAxisAngle(Axis, angle)
             pnt3 -= center3
             pnt3 = Vector3.Transform(pnt3, rotation)

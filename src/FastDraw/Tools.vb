@@ -841,7 +841,7 @@ Public Class Tools
         For i = 0 To Vect.Length - 1
             Point += Vect(i)
         Next
-        Point /= CSng(Vect.Length)
+        Point /= Vect.Length
         Return Point
     End Function
 
@@ -851,7 +851,7 @@ Public Class Tools
         For i = 0 To Vect.Length - 1
             Point += Vect(i)
         Next
-        Point /= CSng(Vect.Length)
+        Point /= Vect.Length
         Return Point
     End Function
 
@@ -863,7 +863,7 @@ Public Class Tools
         For i = 0 To Vect.Length - 1
             Point.VLocation += Vect(i).VLocation
         Next
-        Point.VLocation /= CSng(Vect.Length)
+        Point.VLocation /= Vect.Length
         Return Point
     End Function
 
@@ -1616,8 +1616,8 @@ Public Class Tools
         StepSize = StepSize Mod 18
         If StepSize < 1 Then StepSize = 1
         Dim lastpoint As Vector2 : Dim Point2 As New Vector2(xy.X, xy.Y + radius)
-        Dim END1 As Double = CDbl(360 - StepSize)
-        For angle As Double = 0 To END1 Step CDbl(StepSize)
+        Dim END1 As Double = 360 - StepSize
+        For angle As Double = 0 To END1 Step StepSize
             lastpoint = Point2
             RotatePointYPR(Point2, xy, New Vector3(0, 0, ConvDeg2Rad(StepSize)))
             DrawLine(lastpoint, Point2, Colour)
@@ -1659,7 +1659,7 @@ Public Class Tools
 
 
     Sub DrawFilledCircle(xyz As Vector3, radius As Single, ByRef Colour As Integer, Optional ByRef Tilt As Vector3 = Nothing)
-        DrawFilledShape(xyz, 60, CSng(radius), Colour, Tilt)
+        DrawFilledShape(xyz, 60, radius, Colour, Tilt)
         Statvalues(5) += 1
     End Sub
 
@@ -1695,7 +1695,7 @@ Public Class Tools
         Dim temp As Single = CSng((Slice / 45) + 1)
         Dim END1 = CDbl(Slice)
         DrawLine(Point2, xy, Colour)
-        For angle As Double = 0 To END1 Step CDbl(temp)
+        For angle As Double = 0 To END1 Step temp
             lastpoint = Point2
             RotatePointYPR(Point2, xy, New Vector3(0, 0, ConvDeg2Rad(temp)))
             DrawLine(lastpoint, Point2, Colour)
@@ -1755,7 +1755,7 @@ Public Class Tools
         Dim temp As Single = CSng((Slice / 45) + 1)
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim END1 = CDbl(Slice)
-        For angle As Double = 0 To END1 Step CDbl(temp)
+        For angle As Double = 0 To END1 Step temp
             lastpoint = Point2 : RotatePointAxis(Point2, Location.VLocation, New Vector3(0, 0, 1), theta)
             Triangle(1) = Location
             Triangle(0).VLocation = lastpoint
@@ -1785,7 +1785,7 @@ Public Class Tools
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim END1 = CDbl(Slice)
 
-        For angle As Double = 0 To END1 Step CDbl(temp)
+        For angle As Double = 0 To END1 Step temp
             lastpoint = Point2 : RotatePointAxis(Point2, Location, New Vector3(0, 0, 1), theta)
             Triangle(1) = Location
             Triangle(0) = lastpoint
@@ -1939,13 +1939,12 @@ Public Class Tools
         If LineWidth < 2 Then
             Dim tempxy As Vector2
             For i As Integer = 0 To Lenth
-                tempxy = Vector2.Lerp(StartP, EndP, CSng(i / Lenth))
+                tempxy = Vector2.Lerp(StartP, EndP, i / Lenth)
                 DrawPixel(tempxy, Colour)
             Next
         Else
             Dim z = UseZBuffer : UseZBuffer = False
-            Dim Temp As Single = 0.5
-            Dim tempLW As Single = CSng(LineWidth * Temp)
+            Dim tempLW As Single = LineWidth * 0.5F
             Dim Offset As New Vector3(StartP.X, StartP.Y, 0)
             Dim LineAngle As Single = LineAngle_XY(StartP, EndP)
             Dim TL(2) As Vector3
@@ -1982,7 +1981,7 @@ Public Class Tools
         Dim Lenth As Single = Vector3.Distance(StartP, EndP) : Lenth += 1
         Dim tempxyz As Vector3
         For i As Integer = 0 To Lenth
-            tempxyz = Vector3.Lerp(StartP, EndP, CSng(i / Lenth))
+            tempxyz = Vector3.Lerp(StartP, EndP, i / Lenth)
             DrawPixel(tempxyz, Colour)
         Next
         Statvalues(2) += 1
@@ -2070,7 +2069,7 @@ Public Class Tools
         Else
             Dim divpoint As New Vector2
             ' Same split as the Vector3 overload, without Z.
-            divpoint.Y = CSng((Tpoints(1).Y - Tpoints(0).Y) / (Tpoints(2).Y - Tpoints(0).Y))
+            divpoint.Y = (Tpoints(1).Y - Tpoints(0).Y) / (Tpoints(2).Y - Tpoints(0).Y)
             divpoint = Tpoints(0) + divpoint.Y * (Tpoints(2) - Tpoints(0))
             divpoint.Y = Tpoints(1).Y
             Flatbottom(Tpoints(0), Tpoints(1), divpoint, Colour)
@@ -2140,7 +2139,7 @@ Public Class Tools
                 ' the long edge 0 to 2 at that row, giving a flat-bottom upper half and a flat-top
                 ' lower half. Example: (0,0), (10,5), (4,10) gives t = 5 / 10 = 0.5 and divpoint
                 ' (2, 5). Z is interpolated the same way.
-                divpoint.Y = CSng((Tpoints(1).Y - Tpoints(0).Y) / (Tpoints(2).Y - Tpoints(0).Y))
+                divpoint.Y = (Tpoints(1).Y - Tpoints(0).Y) / (Tpoints(2).Y - Tpoints(0).Y)
                 divpoint = Tpoints(0) + divpoint.Y * (Tpoints(2) - Tpoints(0))
                 divpoint.Y = Tpoints(1).Y
                 Flatbottom(Tpoints(0), Tpoints(1), divpoint, Colour)
@@ -2163,7 +2162,7 @@ Public Class Tools
     Private Sub Flatbottom(ByRef vec0 As Vector2, ByRef vec1 As Vector2, ByRef vec2 As Vector2, ByRef Colour As Integer)
         Dim l1 As Vector2
         Dim l2 As Vector2
-        For y1 = vec0.Y To CSng(vec2.Y)
+        For y1 = vec0.Y To vec2.Y
             l1 = Vector2.Lerp(vec1, vec0, (y1 - vec2.Y) / (vec0.Y - vec1.Y))
             l2 = Vector2.Lerp(vec2, vec0, (y1 - vec2.Y) / (vec0.Y - vec2.Y))
             If l2.X > l1.X Then DrawX(l1, l2, Colour) Else If l2.X < l1.X Then DrawX(l2, l1, Colour)
@@ -2181,7 +2180,7 @@ Public Class Tools
     Private Sub Flattop(ByRef vec0 As Vector2, ByRef vec1 As Vector2, ByRef vec2 As Vector2, ByRef Colour As Integer)
         Dim l1 As Vector2
         Dim l2 As Vector2
-        For y1 = vec0.Y To CSng(vec2.Y)
+        For y1 = vec0.Y To vec2.Y
             l1 = Vector2.Lerp(vec1, vec2, (y1 - vec2.Y) / (vec1.Y - vec2.Y)) 'left side line
             l2 = Vector2.Lerp(vec0, vec2, (y1 - vec2.Y) / (vec0.Y - vec2.Y)) 'right side line
             If l2.X > l1.X Then DrawX(l1, l2, Colour) Else DrawX(l2, l1, Colour)
@@ -2194,7 +2193,7 @@ Public Class Tools
     ''' </summary>
     Private Sub DrawX(ByRef l1 As Vector2, ByRef l2 As Vector2, ByRef Colour As Integer)
         For x1 = CInt(l1.X + 1) To CInt(l2.X)
-            Dim lp As New Vector2(CSng(x1), l2.Y)
+            Dim lp As New Vector2(x1, l2.Y)
             DrawPixel(lp, Colour)
         Next
     End Sub
@@ -2343,7 +2342,7 @@ Public Class Tools
         Dim theta As Single = ConvDeg2Rad(increment)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(0, 0 + Radius, 0)
         Dim cnt As Integer = 0
-        For angle As Double = 0 To 360 Step CDbl(increment)
+        For angle As Double = 0 To 360 Step increment
             Dim Center As Vector3 = Vector3.Zero
             RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
             temps.Add(temppnt)
@@ -2360,7 +2359,7 @@ Public Class Tools
         Dim theta As Single = ConvDeg2Rad(increment)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(0, 0 + Radius, 0)
         Dim cnt As Integer = 0
-        For angle As Double = 0 To 360 Step CDbl(increment)
+        For angle As Double = 0 To 360 Step increment
             Dim Center As Vector3 = Vector3.Zero
             RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
             temps.Add(temppnt.VLocation)
@@ -2378,7 +2377,7 @@ Public Class Tools
         Dim tempXY As New Vector2(0, 0 + Radius)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(tempXY.X, tempXY.Y, 0)
         Dim cnt As Integer = 0
-        For angle As Single = 0 To 360 Step CSng(increment)
+        For angle As Single = 0 To 360 Step increment
             Dim Center As Vector3 = Vector3.Zero
             RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
             tempXY.X = temppnt.VLocation.X : tempXY.Y = temppnt.VLocation.Y
@@ -2482,7 +2481,7 @@ Public Class Tools
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim StartP As Vertex = Nothing : StartP.VLocation = New Vector3(Location.VLocation.X, Location.VLocation.Y + Radius, Location.VLocation.Z)
         Dim cnt As Integer = 0
-        For angle As Double = 0 To 360 + temp Step CDbl(temp)
+        For angle As Double = 0 To 360 + temp Step temp
             RotatePointYPR(StartP, Location.VLocation, New Vector3(0, 0, theta))
             Pnts.Add(StartP)
             cnt += 1
@@ -2610,7 +2609,7 @@ Public Class Tools
         Dim tempv(2) As Vertex
         Dim temp As Single = CSng(360.01 / Sides)
         Dim theta As Single = ConvDeg2Rad(-temp)
-        For angle As Double = 0 To 360 Step CDbl(temp)
+        For angle As Double = 0 To 360 Step temp
             lastpoint = Center : RotatePointAxis(Center, Location.VLocation, New Vector3(0, 0, 1), theta)
             tempv(1) = Location
             tempv(0).VLocation = lastpoint
@@ -2773,7 +2772,7 @@ Public Class Tools
         For yy As Integer = 0 To Segments
             ' The local x holds cos v and y holds sin v. The vertical coordinate is Radius * cos
             ' v, running from +Radius at row 0 to -Radius at the last row.
-            Dim v As Single = PI * CSng(yy) / CSng(Segments)
+            Dim v As Single = PI * yy / Segments
             Dim y As Single = CSng(Math.Sin(v))
             Dim x As Single = CSng(Math.Cos(v))
             For xx As Integer = 0 To Sides
@@ -2873,7 +2872,7 @@ Public Class Tools
     Sub GetTorus(Sides As Integer, Segments As Integer, SegLength As Single, radius As Single, ByRef VertexList() As Vertex, ByRef Point1Indexes() As Integer, ByRef Point2Indexes() As Integer, ByRef Point3Indexes() As Integer, Optional Tilt As Vector3 = Nothing)
         If Sides < 3 Then Sides = 3
         If Segments < 3 Then Segments = 3
-        Dim SL As Single = CSng(SegLength / Segments)   'Get length and radius for the triangles
+        Dim SL As Single = SegLength / Segments   'Get length and radius for the triangles
         GetMesh(Sides, Segments, 8, 8, VertexList, Point1Indexes, Point2Indexes, Point3Indexes) 'Get the calculations from the Mesh code.
         Dim tempVertexes As New List(Of Vertex)(64)
         Dim temp As Single = ConvDeg2Rad(CSng(360.0001 / Sides))
@@ -2886,7 +2885,7 @@ Public Class Tools
             cnt += 1
         Next
         cnt = 0 : temp = ConvDeg2Rad(CSng(360 / SegLength * SL)) : Dim sglen As Single = radius + SL ' Create the Tube's Torus shape
-        Dim MoveCenter As Vector3 = New Vector3(CSng(sglen), 0, 0)
+        Dim MoveCenter As Vector3 = New Vector3(sglen, 0, 0)
         For strt = 0 To VertexList.Length - 1
             VertexList(strt) = tempVertexes(cnt)
             If cnt = Sides Then
@@ -2983,7 +2982,7 @@ Public Class Tools
         Dim Center As Vector3 = Vector3.Zero
         Dim temp As Single = ConvDeg2Rad(CSng(360.01 / Sides))
         Dim topEnd As Vertex : topEnd.VLocation = New Vector3(Center.X, Center.Y + radius, Center.Z)
-        For angle As Double = 0 To 360 Step CDbl(temp)
+        For angle As Double = 0 To 360 Step temp
             RotatePointYPR(topEnd, Center, New Vector3(0, 0, temp))
             tempVertexes.Add((topEnd))
         Next
@@ -3290,7 +3289,7 @@ Public Class Tools
         Next
         TempV.VLocation = Vector3.Zero : tempvertexes.Add(TempV)
         P3 = tempvertexes(0).VLocation : P3.Y += Height : TempV.VLocation = P3 : tempvertexes.Add(TempV)
-        Dim midpoint As New Vector3(Radius, CInt(Height \ 3), 0) 'Offset the shape to center the model on the location point
+        Dim midpoint As New Vector3(Radius, Height \ 3, 0) 'Offset the shape to center the model on the location point
         Array.Resize(Point1Indexes, tempvertexes.Count * 2)
         Array.Resize(Point2Indexes, tempvertexes.Count * 2)
         Array.Resize(Point3Indexes, tempvertexes.Count * 2)
