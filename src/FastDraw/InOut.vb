@@ -70,7 +70,7 @@ Public Class InOut
             Dim fx As IO.Stream = IO.File.Open(fn, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
             fx.Read(fileheader, 0, hlength)
             Dim fString As String = Nothing
-            For n = 0 To 79
+            For n = 0 To hlength - 1
                 fString = fString & Chr(fileheader(n))
             Next
             ' ASCII STL starts with "solid". InStr is 1-based, so this matches near the start. It

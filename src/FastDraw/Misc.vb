@@ -105,8 +105,7 @@ Public Class Misc
         End Function
 
         Public Function FlipNormal(ByVal normal As Vector3) As Vector3
-            normal = normal * -1
-            Return normal
+            Return normal * -1
         End Function
 
         ''' <summary>
@@ -115,27 +114,23 @@ Public Class Misc
         Public Function DotProduct(ByVal x1 As Integer, ByVal y1 As Integer, ByVal x2 As Integer, ByVal y2 As Integer) As Single
             Dim xy1 As New Vector2(x1, y1)
             Dim xy2 As New Vector2(x2, y2)
-            Dim dp As Single = Vector2.Dot(xy1, xy2)
-            Return dp
+            Return Vector2.Dot(xy1, xy2)
         End Function
 
         Public Function DotProduct(ByVal x1 As Single, ByVal y1 As Single, ByVal x2 As Single, ByVal y2 As Single) As Single
             Dim xy1 As New Vector2(x1, y1)
             Dim xy2 As New Vector2(x2, y2)
-            Dim dp As Single = Vector2.Dot(xy1, xy2)
-            Return dp
+            Return Vector2.Dot(xy1, xy2)
         End Function
         Public Function DotProduct(ByVal xy1 As Point, ByVal xy2 As Point) As Single
             Dim xy11 As New Vector2(xy1.X, xy1.Y)
             Dim xy22 As New Vector2(xy2.X, xy2.Y)
-            Dim dp As Single = Vector2.Dot(xy11, xy22)
-            Return dp
+            Return Vector2.Dot(xy11, xy22)
         End Function
         Public Function DotProduct(ByVal xy1 As PointF, ByVal xy2 As Point) As Single
             Dim xy11 As New Vector2(xy1.X, xy1.Y)
             Dim xy22 As New Vector2(xy2.X, xy2.Y)
-            Dim dp As Single = Vector2.Dot(xy11, xy22)
-            Return dp
+            Return Vector2.Dot(xy11, xy22)
         End Function
 
         ''' <summary>
@@ -145,16 +140,14 @@ Public Class Misc
                                             ByVal x2 As Integer, ByVal y2 As Integer, ByVal z2 As Integer) As Vector3
             Dim xyz1 As New Vector3(x1, y1, z1)
             Dim xyz2 As New Vector3(x2, y2, z2)
-            Dim xp As Vector3 = Vector3.Cross(xyz1, xyz2)
-            Return xp
+            Return Vector3.Cross(xyz1, xyz2)
         End Function
 
         Public Function Crossproduct(ByVal x1 As Single, ByVal y1 As Single, ByVal z1 As Single,
                                             ByVal x2 As Single, ByVal y2 As Single, ByVal z2 As Single) As Vector3
             Dim xyz1 As New Vector3(x1, y1, z1)
             Dim xyz2 As New Vector3(x2, y2, z2)
-            Dim xp As Vector3 = Vector3.Cross(xyz1, xyz2)
-            Return xp
+            Return Vector3.Cross(xyz1, xyz2)
         End Function
 
         ''' <summary>

@@ -17,7 +17,6 @@ Public Class Text16
         If TxtString.Length > 0 Then
             Dim TarArray As Int32() = New Int32(TxtString.Length - 1) {}
             For i As Int32 = 1 To TxtString.Length
-                Dim cha As String = Mid(TxtString, i, 1)
                 ' A character at or above 256 skips both branches. Its slot keeps the array
                 ' default of 0, the same as an unset entry.
                 If (AscW(Mid(TxtString, i, 1)) < 256) Then

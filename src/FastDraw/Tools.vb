@@ -180,7 +180,6 @@ Public Class Tools
     Sub Makebmp(ByRef bmp As Bitmap)
         Dim rec As Rectangle = New Rectangle(0, 0, ImageWidth, ImageHeight)
         bmp = Makebitmap(rec)
-        Return
     End Sub
 
     Private Function Makebitmap(rec As Rectangle) As Bitmap
@@ -806,14 +805,12 @@ Public Class Tools
     End Sub
 
     Sub SetCamPosition(x As Integer, y As Integer, z As Integer) 'Sets the camera position in the world
-        Dim xyz As New Vector3(x, y, z)
-        CameraPos = xyz
+        CameraPos = New Vector3(x, y, z)
         SetCamera()
     End Sub
 
     Sub SetCamPosition(x As Single, y As Single, z As Single) 'Sets the camera position in the world
-        Dim xyz As New Vector3(x, y, z)
-        CameraPos = xyz
+        CameraPos = New Vector3(x, y, z)
         SetCamera()
     End Sub
 
@@ -1053,7 +1050,6 @@ Public Class Tools
         If Location < ArraySize AndAlso Location > -1 Then
             If UseAlpha Then  : Pixel(Location, xyz.Z, Colour) : Else : PixelNoAA(Location, xyz.Z, Colour) : End If
         End If
-        Return
     End Sub
 
 
@@ -1083,7 +1079,6 @@ Public Class Tools
             Bigarray(Location) = Colour
             Statvalues(1) += 1
         End If
-        Return
     End Sub
 
 
@@ -1399,14 +1394,14 @@ Public Class Tools
     ''' CurvePts must already hold at least Segments + 1 entries. It is filled, not resized.
     ''' </summary>
     Sub GetBezier(Segments As Integer, StartP As Vector3, Control1 As Vector3, Control2 As Vector3, EndP As Vector3, ByRef CurvePts As Vector3())
-        Dim Points(Segments) As Vector3 : CurvePts(0) = StartP
+        CurvePts(0) = StartP
         For step1 = 1 To Segments
             Dim t As Single = CSng(step1 / Segments)
             CurvePts(step1) = Bezpoint(StartP, Control1, Control2, EndP, t)
         Next
     End Sub
     Sub GetBezier(Segments As Integer, StartP As Vector2, Control1 As Vector2, Control2 As Vector2, EndP As Vector2, ByRef CurvePts As Vector2())
-        Dim Points(Segments) As Vector3 : CurvePts(0) = StartP
+        CurvePts(0) = StartP
         For step1 = 1 To Segments
             Dim t As Single = CSng(step1 / Segments)
             CurvePts(step1) = Bezpoint(StartP, Control1, Control2, EndP, t)
@@ -1542,7 +1537,6 @@ Public Class Tools
     ''' </summary>
     Sub DrawFilledEllipse(Center As Vector2, Wide As Integer, ByRef High As Integer, ByRef col As Integer, Optional ByRef Tilt As Vector3 = Nothing, Optional ByRef Qlty As Integer = 32)
         Dim Pnts As New List(Of Vector2)
-        Pnts = New List(Of Vector2)
         Dim theta As Double = 2 * Math.PI / Qlty
         For i As Integer = 0 To Qlty - 1
             Dim angle As Double = i * theta
@@ -2341,12 +2335,9 @@ Public Class Tools
         Dim increment As Single = 360 / shape
         Dim theta As Single = ConvDeg2Rad(increment)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(0, 0 + Radius, 0)
-        Dim cnt As Integer = 0
         For angle As Double = 0 To 360 Step increment
-            Dim Center As Vector3 = Vector3.Zero
-            RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
+            RotatePointYPR(temppnt, Vector3.Zero, New Vector3(0, 0, theta))
             temps.Add(temppnt)
-            cnt += 1
         Next
         pnts = temps.ToArray
     End Sub
@@ -2358,12 +2349,9 @@ Public Class Tools
         Dim increment As Single = 360 / shape
         Dim theta As Single = ConvDeg2Rad(increment)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(0, 0 + Radius, 0)
-        Dim cnt As Integer = 0
         For angle As Double = 0 To 360 Step increment
-            Dim Center As Vector3 = Vector3.Zero
-            RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
+            RotatePointYPR(temppnt, Vector3.Zero, New Vector3(0, 0, theta))
             temps.Add(temppnt.VLocation)
-            cnt += 1
         Next
         pnts = temps.ToArray
     End Sub
@@ -2376,13 +2364,10 @@ Public Class Tools
         Dim theta As Single = ConvDeg2Rad(increment)
         Dim tempXY As New Vector2(0, 0 + Radius)
         Dim temppnt As Vertex = Nothing : temppnt.VLocation = New Vector3(tempXY.X, tempXY.Y, 0)
-        Dim cnt As Integer = 0
         For angle As Single = 0 To 360 Step increment
-            Dim Center As Vector3 = Vector3.Zero
-            RotatePointYPR(temppnt, Center, New Vector3(0, 0, theta))
+            RotatePointYPR(temppnt, Vector3.Zero, New Vector3(0, 0, theta))
             tempXY.X = temppnt.VLocation.X : tempXY.Y = temppnt.VLocation.Y
             temps.Add(tempXY)
-            cnt += 1
         Next
         pnts = temps.ToArray
     End Sub
@@ -2448,12 +2433,10 @@ Public Class Tools
         Dim Temp As Single = CSng(360.01 / Sides)
         Dim theta As Single = ConvDeg2Rad(Temp)
         Dim StartP As New Vector2(xy.X, xy.Y + Radius)
-        Dim cnt As Integer = 0
         Dim END1 = 360 + Temp
         For angle As Single = 0 To END1 Step Temp
             RotatePointYPR(StartP, xy, New Vector3(0, 0, theta))
             Pnts.Add(StartP)
-            cnt += 1
         Next
         ' For a ByRef parameter, VB passes a List item by copy-in and copy-out. The call works on
         ' a temporary, and the list is updated only by the write-back afterwards.
@@ -2480,11 +2463,9 @@ Public Class Tools
         Dim temp As Single = CSng(360.01 / Sides)
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim StartP As Vertex = Nothing : StartP.VLocation = New Vector3(Location.VLocation.X, Location.VLocation.Y + Radius, Location.VLocation.Z)
-        Dim cnt As Integer = 0
         For angle As Double = 0 To 360 + temp Step temp
             RotatePointYPR(StartP, Location.VLocation, New Vector3(0, 0, theta))
             Pnts.Add(StartP)
-            cnt += 1
         Next
         RotatePointYPR(Pnts(0), Location.VLocation, Tilt)
         For i = 1 To Pnts.Count - 1
@@ -2879,8 +2860,7 @@ Public Class Tools
         Dim tempV As Vertex : tempV.VLocation = New Vector3(0, 0 + radius, 0)
         Dim cnt As Integer = 0
         For angle As Double = temp To 360 - temp Step temp
-            Dim Center As Vector3 = Vector3.Zero
-            RotatePointYPR(tempV, Center, New Vector3(0, 0, temp))
+            RotatePointYPR(tempV, Vector3.Zero, New Vector3(0, 0, temp))
             tempVertexes.Add(tempV)
             cnt += 1
         Next
@@ -2997,7 +2977,6 @@ Public Class Tools
             If cnt > Sides Then cnt = 0 : zpos += inc
         Next
         If Tilt <> Nothing Then
-            Dim TiltC As New Vector3(CSng(0), 0, CSng(Length / 2))
             RotateAroundCenter(VertexList, Tilt)
         End If
     End Sub
