@@ -62,16 +62,16 @@ Public Class InOut
         ''' Each record holds a normal (12 bytes), three vertices (36 bytes) and a 2-byte attribute.
         ''' </summary>
         Private Sub ReadSTL(ByVal fn As String)
-            Dim hlength As Integer = 80
+            Dim readLength As Integer = 80
             ' Upper bound 80 gives 81 bytes. The same buffer is reused for the 4-byte count and
             ' each 50-byte record.
-            Dim fileheader(hlength) As Byte
+            Dim buffer(readLength) As Byte
             Dim TriCount As Integer
             Dim fx As IO.Stream = IO.File.Open(fn, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
-            fx.Read(fileheader, 0, hlength)
+            fx.Read(buffer, 0, readLength)
             Dim fString As String = Nothing
-            For n = 0 To hlength - 1
-                fString = fString & Chr(fileheader(n))
+            For n = 0 To readLength - 1
+                fString = fString & Chr(buffer(n))
             Next
             ' ASCII STL starts with "solid". InStr is 1-based, so this matches near the start. It
             ' only warns, and reading continues as binary.
@@ -79,31 +79,31 @@ Public Class InOut
                 MsgBox("This could be an ASCII format stl file" & vbCrLf &
                    "It may not load correctly.")
             End If
-            hlength = 4
-            fx.Read(fileheader, 0, hlength)
-            TriCount = BitConverter.ToInt32(fileheader, 0)
-            hlength = (4 * 12) + 2
+            readLength = 4
+            fx.Read(buffer, 0, readLength)
+            TriCount = BitConverter.ToInt32(buffer, 0)
+            readLength = (4 * 12) + 2
             ' Whole records left after the count. For example, 110 bytes remaining gives 2, so a
             ' header count of 5 reads only 2 triangles. A negative count reads none.
-            Dim maxTris As Long = (fx.Length - fx.Position) \ hlength
+            Dim maxTris As Long = (fx.Length - fx.Position) \ readLength
             If TriCount > maxTris Then TriCount = CInt(maxTris)
             Dim vertz As Tools.Vertex = Nothing
             For n = 0 To TriCount - 1
-                fx.Read(fileheader, 0, hlength)
+                fx.Read(buffer, 0, readLength)
                 ' The stored normal at offset 0 is skipped. The second vertex is stored first,
                 ' then the first, then the third. Changing this order reverses the winding and so
                 ' the sign of a normal from MakeNormal.
-                vertz.VLocation.X = BitConverter.ToSingle(fileheader, 24)
-                vertz.VLocation.Y = BitConverter.ToSingle(fileheader, 28)
-                vertz.VLocation.Z = BitConverter.ToSingle(fileheader, 32)
+                vertz.VLocation.X = BitConverter.ToSingle(buffer, 24)
+                vertz.VLocation.Y = BitConverter.ToSingle(buffer, 28)
+                vertz.VLocation.Z = BitConverter.ToSingle(buffer, 32)
                 Vertexes.Add(vertz)
-                vertz.VLocation.X = BitConverter.ToSingle(fileheader, 12)
-                vertz.VLocation.Y = BitConverter.ToSingle(fileheader, 16)
-                vertz.VLocation.Z = BitConverter.ToSingle(fileheader, 20)
+                vertz.VLocation.X = BitConverter.ToSingle(buffer, 12)
+                vertz.VLocation.Y = BitConverter.ToSingle(buffer, 16)
+                vertz.VLocation.Z = BitConverter.ToSingle(buffer, 20)
                 Vertexes.Add(vertz)
-                vertz.VLocation.X = BitConverter.ToSingle(fileheader, 36)
-                vertz.VLocation.Y = BitConverter.ToSingle(fileheader, 40)
-                vertz.VLocation.Z = BitConverter.ToSingle(fileheader, 44)
+                vertz.VLocation.X = BitConverter.ToSingle(buffer, 36)
+                vertz.VLocation.Y = BitConverter.ToSingle(buffer, 40)
+                vertz.VLocation.Z = BitConverter.ToSingle(buffer, 44)
                 Vertexes.Add(vertz)
             Next
             fx.Close()

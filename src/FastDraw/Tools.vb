@@ -2491,15 +2491,15 @@ Public Class Tools
     Sub GetFilledShape(Sides As Integer, Radius As Single, ByRef VertexList() As Vertex, ByRef P1() As Integer, ByRef P2() As Integer, ByRef P3() As Integer)
         If Sides < 3 Then Sides = 3
         ReDim VertexList(Sides * 3 - 1), P1(Sides - 1), P2(Sides - 1), P3(Sides - 1)
-        Dim center As New Vector3(0, Radius, 0)
+        Dim rimpoint As New Vector3(0, Radius, 0)
         Dim startp As Vector3
         Dim Triangle(2) As Vector3
         Dim temp As Single = CSng(360.01 / Sides)
         Dim theta As Single = ConvDeg2Rad(-temp)
         Dim cnt As Integer = 0
         For point As Integer = 0 To Sides * 3 - 3 Step 3    ' skip by 3, 1 triangle at a time.
-            startp = center : RotatePointAxis(center, Vector3.Zero, New Vector3(0, 0, 1), theta)
-            Triangle(0) = startp : Triangle(1) = Vector3.Zero : Triangle(2) = center
+            startp = rimpoint : RotatePointAxis(rimpoint, Vector3.Zero, New Vector3(0, 0, 1), theta)
+            Triangle(0) = startp : Triangle(1) = Vector3.Zero : Triangle(2) = rimpoint
             VertexList(point).VLocation = Triangle(0) : P1(cnt) = point
             VertexList(point + 1).VLocation = Triangle(1) : P2(cnt) = point + 1
             VertexList(point + 2).VLocation = Triangle(2) : P3(cnt) = point + 2
@@ -2579,22 +2579,22 @@ Public Class Tools
     ''' <summary>
     ''' 360.01 keeps the triangle count at Sides. Sides 6 gives a step of 60.00167, so the loop from
     ''' 0 to 360 runs 6 times; exactly 60 would run 7 times and draw the first triangle twice.
-    ''' Center holds the moving rim point, starting straight above Location. The negative angle
-    ''' turns it the opposite way to DrawShape. Each triangle is (previous rim point, Location, new
+    ''' rimpoint moves round the rim, starting straight above Location. The negative angle turns
+    ''' it the opposite way to DrawShape. Each triangle is (previous rim point, Location, new
     ''' rim point).
     ''' </summary>
     Sub DrawFilledShape(Location As Vertex, Sides As Integer, Radius As Single, Colour As Integer, Optional Tilt As Vector3 = Nothing)
         If Sides < 3 Then Sides = 3
-        Dim Center As New Vector3(Location.VLocation.X, Location.VLocation.Y + Radius, Location.VLocation.Z)
+        Dim rimpoint As New Vector3(Location.VLocation.X, Location.VLocation.Y + Radius, Location.VLocation.Z)
         Dim lastpoint As Vector3
         Dim tempv(2) As Vertex
         Dim temp As Single = CSng(360.01 / Sides)
         Dim theta As Single = ConvDeg2Rad(-temp)
         For angle As Double = 0 To 360 Step temp
-            lastpoint = Center : RotatePointAxis(Center, Location.VLocation, New Vector3(0, 0, 1), theta)
+            lastpoint = rimpoint : RotatePointAxis(rimpoint, Location.VLocation, New Vector3(0, 0, 1), theta)
             tempv(1) = Location
             tempv(0).VLocation = lastpoint
-            tempv(2).VLocation = Center
+            tempv(2).VLocation = rimpoint
             If Tilt = Nothing = False Then RotateTriangle(tempv, Location.VLocation, Tilt)
             If UseWireFrame = True Then DrawTriangle(tempv, Colour) Else DrawFilledTriangle(tempv, Colour)
         Next
@@ -2751,16 +2751,16 @@ Public Class Tools
         Const PI As Single = 3.1415927
         Dim PI2 As Single = PI * 2
         For yy As Integer = 0 To Segments
-            ' The local x holds cos v and y holds sin v. The vertical coordinate is Radius * cos
-            ' v, running from +Radius at row 0 to -Radius at the last row.
+            ' The vertical coordinate is Radius * cos v, running from +Radius at row 0 to -Radius
+            ' at the last row.
             Dim v As Single = PI * yy / Segments
-            Dim y As Single = CSng(Math.Sin(v))
-            Dim x As Single = CSng(Math.Cos(v))
+            Dim sinV As Single = CSng(Math.Sin(v))
+            Dim cosV As Single = CSng(Math.Cos(v))
             For xx As Integer = 0 To Sides
                 Dim U As Single = PI2 * CSng(xx / Sides)
-                vl(point).VLocation.X = y * CSng(Math.Cos(U))
-                vl(point).VLocation.Y = x
-                vl(point).VLocation.Z = y * CSng(Math.Sin(U))
+                vl(point).VLocation.X = sinV * CSng(Math.Cos(U))
+                vl(point).VLocation.Y = cosV
+                vl(point).VLocation.Z = sinV * CSng(Math.Sin(U))
                 vl(point).VLocation *= Radius
                 point += 1
             Next
