@@ -104,7 +104,7 @@ Public Class Tools
         _ImageCenterX = Size.Width / 2
         _ImageCenterY = Size.Height / 2
         ArraySize = Size.Width * Size.Height
-        BackColour = -16777216
+        BackColour = Color.Black.ToArgb
         Array.Resize(Bigarray, ArraySize)
         Array.Resize(Zbuffer, ArraySize + 10)
         Dim PF As PixelFormat = Nothing
@@ -129,7 +129,7 @@ Public Class Tools
         _ImageCenterX = Size.Width / 2
         _ImageCenterY = Size.Height / 2
         ArraySize = Size.Width * Size.Height
-        BackColour = -16777216
+        BackColour = Color.Black.ToArgb
         Array.Resize(Bigarray, ArraySize)
         Array.Resize(Zbuffer, ArraySize + 10)
         Dim PF As PixelFormat = Nothing
@@ -151,7 +151,7 @@ Public Class Tools
         _ImageCenterX = Width / 2
         _ImageCenterY = Height / 2
         ArraySize = Width * Height 'Set image Size value
-        BackColour = -16777216
+        BackColour = Color.Black.ToArgb
         Array.Resize(Bigarray, ArraySize)
         Array.Resize(Zbuffer, ArraySize + 10)
         Dim PF As PixelFormat
@@ -2748,7 +2748,7 @@ Public Class Tools
         GetMesh(Sides, Segments, 8, 8, vl, p1, p2, p3)
 
         Dim point As Integer = 0
-        Const PI As Single = 3.1415927
+        Const PI As Single = CSng(Math.PI)
         Dim PI2 As Single = PI * 2
         For yy As Integer = 0 To Segments
             ' The vertical coordinate is Radius * cos v, running from +Radius at row 0 to -Radius
