@@ -35,7 +35,7 @@ Public Class Form1
         'create the drawing environment
         'new version - now includes setting the resolution of the working image buffer independantly of the screen size (backed my memory bitmap)
         Canvas = New Tools(Screen.PrimaryScreen.Bounds, True)
-        Dim extcmdargs(10) As String
+        Dim extcmdargs() As String
         extcmdargs = Environment.GetCommandLineArgs
         If extcmdargs.Length > 1 Then
             ' The switch checks run in this order: "c" selects settings mode, any "p" ends the
@@ -104,7 +104,7 @@ Public Class Form1
     Sub SetDisplay()
         PictureBox1.Location = New Point(0, 0)
         Dim r(), g(), b() As Integer
-        Dim tilt As New Integer
+        Dim tilt As Integer
         tilt = rng.Next(30, 90)
         ' The form covers the whole virtual screen across all monitors. Canvas is sized from the
         ' primary screen, so the stretched background maps one onto the other.
@@ -273,7 +273,7 @@ Public Class Form1
                                   End Sub)
 
         If Configmode Then
-            Dim r As Single = Canvas.Normalise(0, 50, CSng(sw.ElapsedMilliseconds))
+            Dim r As Single = Canvas.Normalise(0, 50, sw.ElapsedMilliseconds)
             ' The value is clamped so a frame slower than the 0-50 ms range cannot push the meter
             ' colours past their end values.
             If r > 1 Then r = 1
