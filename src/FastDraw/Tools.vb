@@ -1686,7 +1686,7 @@ Public Class Tools
         Dim p = UsePerspective
         Dim z = UseZBuffer
         UseZBuffer = False : UsePerspective = False
-        Dim temp As Single = CSng((Slice / 45) + 1)
+        Dim temp As Single = (Slice / 45) + 1
         Dim END1 = CDbl(Slice)
         DrawLine(Point2, xy, Colour)
         For angle As Double = 0 To END1 Step temp
@@ -1746,7 +1746,7 @@ Public Class Tools
         Dim lastpoint As Vector3
         Dim Point2 As New Vector3(Location.VLocation.X, Location.VLocation.Y + Radius, Location.VLocation.Z)
         Dim Triangle(2) As Vertex
-        Dim temp As Single = CSng((Slice / 45) + 1)
+        Dim temp As Single = (Slice / 45) + 1
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim END1 = CDbl(Slice)
         For angle As Double = 0 To END1 Step temp
@@ -1775,7 +1775,7 @@ Public Class Tools
         Dim lastpoint As Vector3
         Dim Point2 As New Vector3(Location.X, Location.Y + Radius, Location.Z)
         Dim Triangle(2) As Vector3
-        Dim temp As Single = CSng((Slice / 45) + 1)
+        Dim temp As Single = (Slice / 45) + 1
         Dim theta As Single = ConvDeg2Rad(temp)
         Dim END1 = CDbl(Slice)
 
@@ -2964,7 +2964,7 @@ Public Class Tools
         Dim topEnd As Vertex : topEnd.VLocation = New Vector3(Center.X, Center.Y + radius, Center.Z)
         For angle As Double = 0 To 360 Step temp
             RotatePointYPR(topEnd, Center, New Vector3(0, 0, temp))
-            tempVertexes.Add((topEnd))
+            tempVertexes.Add(topEnd)
         Next
         ' Each ring takes Sides + 1 consecutive entries, the row width of the GetMesh grid, and
         ' all of them get the same Z. Z rises by Length \ Segments + 1 per ring; 100 and 3 give
